@@ -430,15 +430,15 @@ Public Class ClassWorkloadModeller
     End Sub
 
     Private Sub buttonModellingSetStationsClick(ByVal sender As Object, ByVal e As SisClickArgs)
-        buttonModellingSet(e.MapModeller, ClassModelling.ModellingRunType.Stations)
+        buttonModellingSet(e.MapModeller, ModellingSet.Stations)
     End Sub
 
     Private Sub buttonModellingSetAppliancesClick(ByVal sender As Object, ByVal e As SisClickArgs)
-        buttonModellingSet(e.MapModeller, ClassModelling.ModellingRunType.Appliances)
+        buttonModellingSet(e.MapModeller, ModellingSet.Appliances)
     End Sub
 
     Private Sub buttonModellingSetCalloutsClick(ByVal sender As Object, ByVal e As SisClickArgs)
-        buttonModellingSet(e.MapModeller, ClassModelling.ModellingRunType.PredefinedCallouts)
+        buttonModellingSet(e.MapModeller, ModellingSet.Callouts)
     End Sub
 
     ''' <summary>
@@ -471,7 +471,7 @@ Public Class ClassWorkloadModeller
     End Sub
 
     Private Sub buttonModellingShiftsClick(ByVal sender As Object, ByVal e As SisClickArgs)
-        buttonModellingSet(e.MapModeller, ClassModelling.ModellingRunType.ShiftPatterns)
+        buttonModellingSet(e.MapModeller, ModellingSet.Shifts)
     End Sub
 
     Private Sub buttonModellingTurnoutClick(ByVal sender As Object, ByVal e As SisClickArgs)

@@ -210,7 +210,7 @@ Public Class FormCompareWorkbooks
         Next
         'promptForExcelFile (check if workbook already exists) and compare workbooks
         If promptForExcelFile(_sis, "", LabelExcelFileName) Then
-            If (gvRunMode = RunMode.Normal) Then
+            If (gvRunMode = RunMode.User) Then
                 ' Disable the form buttons to prevent the user pressing "Close"
                 ButtonCompare.Enabled = False
                 ButtonClose.Enabled = False

@@ -46,7 +46,7 @@ Public Class FormExport
             Me.Text = "Edit Export in batch"
             ModelSeed = sisLib.sisGetProfileStr(_sis, "WorkloadModeller::Modelling::Batch::ModelName$", "")
             LabelExcelFileName.Text = sisLib.sisGetProfileStr(_sis, "WorkloadModeller::Modelling::Batch::OutputFileName$", "")
-        ElseIf gvRunMode = RunMode.Normal Then
+        ElseIf gvRunMode = RunMode.User Then
             ModelSeed = sisLib.sisGetProfileStr(_sis, "WorkloadModeller::Modelling::LastModel$", "")
         End If
 

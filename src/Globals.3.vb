@@ -326,7 +326,7 @@ Partial Module Globals
     ''' <param name="sql">The sql to invoke</param>
     ''' <param name="OutputAnyErrorMessage">If true, then any message popup immediately</param>
     ''' <returns>True if it worked (and didn't output an error)</returns>
-    Public Function ExecuteSql(ByVal sql As String, ByVal OutputAnyErrorMessage As Boolean, Optional ByRef rowsAffected As Integer = 0) As Boolean
+    Public Function ExecuteSql(ByVal sql As String, Optional ByVal OutputAnyErrorMessage As Boolean = True, Optional ByRef rowsAffected As Integer = 0) As Boolean
         If WriteSqlToAuditFile Then AuditFileWrite(sql, False)
 
         If gvAccessCn Is Nothing Then gvAccessCn = New OleDb.OleDbConnection

@@ -734,7 +734,7 @@ Partial Module Globals
         Dim sfdSaveFileDialog As New SaveFileDialog
         ' Only manual edit asks before overwriting. Batch modes accept an existing file name
         ' silently.
-        If gvRunMode = RunMode.ManualEdit Then
+        If gvRunMode = RunMode.User Then
             'Set the title
             sfdSaveFileDialog.Title = title
             'See if we should prompt the user if the file already exists.

@@ -9,12 +9,6 @@ Imports System.IO
 Imports System.Data.SQLite
 
 Partial Module Globals
-    Enum RunMode
-        Develop
-        User
-        Test
-    End Enum
-
     Public gvRunMode As RunMode = RunMode.User
     Public ExcelFormatting As ExcelFormatOptions = New ExcelFormatOptions()
     '

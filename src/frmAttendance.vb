@@ -47,7 +47,7 @@ Public Class frmAttendance
             ' promptForExcelFile later receives it.
             LabelExcelFileName.Text = sisLib.sisGetProfileStr(sis, "WorkloadModeller::Modelling::Batch::OutputFileName$", "")
             ButtonCompare.Enabled = False
-        ElseIf gvRunMode = RunMode.Normal Then
+        ElseIf gvRunMode = RunMode.User Then
             sis_Model = sisLib.sisGetProfileStr(sis, "WorkloadModeller::Modelling::LastModel$", "")
         End If
 
@@ -150,7 +150,7 @@ Public Class frmAttendance
             Exit Sub
         End If
 
-        If gvRunMode = RunMode.Normal Then
+        If gvRunMode = RunMode.User Then
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
             Dim frmNew As New frmResults(sis)
             frmNew.StartPosition = FormStartPosition.CenterScreen

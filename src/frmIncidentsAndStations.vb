@@ -47,7 +47,7 @@ Public Class frmIncidentsAndStations
             Me.Text = "Edit Incident analysis in batch"
             LastModel = sisGetProfileStr(sis, "WorkloadModeller::Modelling::Batch::ModelName$", "")
             LabelExcelFileName.Text = sisGetProfileStr(sis, "WorkloadModeller::Modelling::Batch::OutputFileName$", "")
-        ElseIf gvRunMode = RunMode.Normal Then
+        ElseIf gvRunMode = RunMode.User Then
             'default behaviour
             LastModel = sisGetProfileStr(sis, "WorkloadModeller::Modelling::LastModel$", "")
         End If
@@ -162,7 +162,7 @@ Public Class frmIncidentsAndStations
         End If
         ' In both batch modes nothing is calculated here. Setting DialogResult closes the modal
         ' dialog and hands the chosen options back to the caller.
-        If gvRunMode = RunMode.Normal Then
+        If gvRunMode = RunMode.User Then
             Cursor.Current = Cursors.WaitCursor
             Dim fResults As New frmResults(sis)
             fResults.StartPosition = FormStartPosition.CenterScreen 'screen center 

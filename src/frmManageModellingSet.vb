@@ -399,7 +399,7 @@ Public Class frmManageModellingSet
                 Cursor.Current = Cursors.Default
 
             Case 0 'RS,
-                Dim frm As New FormCopySet(Me, CopySetType.ResouceSet)
+                Dim frm As New FormCopySet(Me, ModellingSet.Appliances)
                 frm.Owner = Me
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()
@@ -460,7 +460,7 @@ Public Class frmManageModellingSet
                     Exit Sub
                 End If
 
-                Dim frm As New FormCopySet(Me, CopySetType.Shift)
+                Dim frm As New FormCopySet(Me, ModellingSet.Shifts)
                 frm.Owner = Me
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()
@@ -475,7 +475,7 @@ Public Class frmManageModellingSet
                 End If
 
             Case 4 'NamedPeriod
-                Dim frm As New FormCopySet(Me, CopySetType.NamedPeriod)
+                Dim frm As New FormCopySet(Me, ModellingSet.NamedPeriods)
                 frm.Owner = Me
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()
@@ -491,7 +491,7 @@ Public Class frmManageModellingSet
                     PopulateLvExtended(ModellingSet.NamedPeriods)
                 End If
             Case 5 'DeploymentRule
-                Dim frm As New FormCopySet(Me, CopySetType.DeploymentRule)
+                Dim frm As New FormCopySet(Me, ModellingSet.DeploymentRules)
                 frm.Owner = Me
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()
@@ -507,7 +507,7 @@ Public Class frmManageModellingSet
                     PopulateLvExtended(ModellingSet.DeploymentRules)
                 End If
             Case 2 'StationSets
-                Dim frm As New FormCopySet(Me, CopySetType.StationSet)
+                Dim frm As New FormCopySet(Me, ModellingSet.Stations)
                 frm.Owner = Me
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()
@@ -548,7 +548,7 @@ Public Class frmManageModellingSet
                 End If
             Case 6 'Prioritisation
 
-                Dim frm As New FormCopySet(Me, CopySetType.Prioritisation)
+                Dim frm As New FormCopySet(Me, ModellingSet.Prioritisation)
                 frm.Owner = Me
                 frm.StartPosition = FormStartPosition.CenterParent
                 frm.ShowDialog()

@@ -120,7 +120,7 @@ Public Class frmModelling
         ' In Immediate mode the dialog stays open after the run, so several models can be run in
         ' turn. The batch modes only set DialogResult, which closes the modal dialog.
         Select Case gvRunMode
-            Case RunMode.Immediate
+            Case RunMode.User
                 ' The wait cursor holds only while ModelOot runs synchronously on the UI thread.
                 Cursor.Current = Cursors.WaitCursor
 

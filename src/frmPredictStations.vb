@@ -121,7 +121,7 @@ Public Class frmPredictStations
         If promptForExcelFile(sis, "Predict Stations file", LabelExcelFileName) Then
             ' The model runs on the UI thread, so the wait cursor covers the whole run and the
             ' form stays open afterwards.
-            If gvRunMode = RunMode.Run Then
+            If gvRunMode = RunMode.User Then
                 Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
                 ModelStationAllocation(sis, gvSelectedCalloutTable, gvSelectedApplianceTable, gvSelectedStationTable, LabelExcelFileName.Text)
                 Cursor.Current = System.Windows.Forms.Cursors.Default

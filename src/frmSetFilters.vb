@@ -297,15 +297,15 @@ Public Class frmSetFilters
         ' The same filters are built twice, False for incidents and True for callouts. Each view
         ' is dropped before the next is created, and the counts are shown only if both views were
         ' built.
-        Dim ViewName As String = CreateFilteredView(sis, TableName, False)
+        Dim ViewName As String = CreateFilteredView(sis, TableName, False, "")
         If ViewName <> "" Then
             IncidentCount = CountRecords(ViewName)
-            ExecuteSql("DROP VIEW " & ViewName)
+            ExecuteSql("DROP VIEW " & ViewName, False)
 
-            ViewName = CreateFilteredView(sis, TableName, True)
+            ViewName = CreateFilteredView(sis, TableName, True, "")
             If ViewName <> "" Then
                 CalloutCount = CountRecords(ViewName)
-                ExecuteSql("DROP VIEW " & ViewName)
+                ExecuteSql("DROP VIEW " & ViewName, False)
 
 
                 Dim sb As New System.Text.StringBuilder

@@ -47,7 +47,7 @@ Public Class frmUnitUtilisation
             modelName = sisGetProfileStr(Me.sis, "WorkloadModeller::Modelling::Batch::ModelName$", "")
             Me.LabelExcelFileName.Text = sisGetProfileStr(Me.sis, "WorkloadModeller::Modelling::Batch::OutputFileName$", "")
             Me.ButtonCompare.Enabled = False
-        ElseIf Globals.gvRunMode = Globals.RunMode.None Then
+        ElseIf Globals.gvRunMode = Globals.RunMode.User Then
             modelName = sisGetProfileStr(Me.sis, "WorkloadModeller::Modelling::LastModel$", "") 'check last model
         End If
 
@@ -1530,7 +1530,7 @@ Public Class frmUnitUtilisation
         If Globals.promptForExcelFile(sis, strMessage, Me.LabelExcelFileName) Then
             ' Only the interactive mode runs the analysis here. Batch setup and edit just close
             ' with OK, leaving the settings in the profile.
-            If Globals.gvRunMode = Globals.RunMode.None Then
+            If Globals.gvRunMode = Globals.RunMode.User Then
                 'if file already exists, try to delete it
                 If System.IO.File.Exists(Me.LabelExcelFileName.Text) Then
                     Try

@@ -130,7 +130,7 @@ Partial Module modellingCommonCode
             sb.Append("Do you want to continue?")
             ' Only interactive runs ask the user. Every other run mode logs the shortfall to the
             ' audit file and continues as if the answer were Yes.
-            If gvRunMode = enumRunMode.enumRunMode_PROG Then
+            If gvRunMode = RunMode.User Then
                 'ask the user if (s)he wants to continue
                 If topMostMsgBox(sb.ToString, MessageBoxButtons.YesNo, MessageBoxIcon.Question, gvMsgBoxTitle) = vbYes Then
                     Return True

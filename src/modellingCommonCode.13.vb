@@ -426,7 +426,7 @@ Partial Friend Module modellingCommonCode
             strOutput.Append(vbNewLine)
             strOutput.Append("Do you want to continue?")
 
-            If gvRunMode = Globals.RunMode.Normal Then
+            If gvRunMode = Globals.RunMode.User Then
                 allOk = topMostMsgBox(strOutput.ToString(), MessageBoxButtons.YesNo, MessageBoxIcon.Question, gvMsgBoxTitle) = MsgBoxResult.Yes
             Else
                 AuditFileWriteNoTab(strOutput.ToString())
@@ -529,7 +529,7 @@ Partial Friend Module modellingCommonCode
         ' In normal mode a message box is shown. Otherwise the message goes to the audit file,
         ' marked by icon: Error as "**** ERROR - … ****", Exclamation as "** … **", and others
         ' unmarked.
-        If gvRunMode = RunMode.Normal Then
+        If gvRunMode = RunMode.User Then
             topMostMsgBox(message, MessageBoxButtons.OK, icon, gvMsgBoxTitle)
         Else
             If icon = MessageBoxIcon.Error Then

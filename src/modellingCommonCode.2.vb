@@ -152,7 +152,7 @@ Partial Module modellingCommonCode
         ' model general purpose appliances
         _generalPurposeVehicleClasses = getListGeneralPurposeVc(Nothing)
         If _generalPurposeVehicleClasses.Count = 0 Then
-            If gvRunMode = RunModeEnum.Interactive Then
+            If gvRunMode = RunMode.User Then
                 If topMostMsgBox("There are no general purpose vehicle classes set up in the database" & vbCrLf & vbCrLf &
                        "Do you want to continue?", MessageBoxButtons.YesNo, MessageBoxIcon.Question, gvMsgBoxTitle) = MsgBoxResult.No Then Exit Sub
             Else
@@ -238,7 +238,7 @@ Partial Module modellingCommonCode
             ' purpose here only if this resource set contains it.
             _generalPurposeVehicleClasses = getListGeneralPurposeVc(Appliances)
             If _generalPurposeVehicleClasses.Count = 0 Then
-                If gvRunMode = RunModeEnum.Interactive Then
+                If gvRunMode = RunMode.User Then
                     If topMostMsgBox("There are no general purpose appliances in this resource set" & vbCrLf & vbCrLf &
                            "Do you want to continue?", MessageBoxButtons.YesNo, MessageBoxIcon.Question, gvMsgBoxTitle) = MsgBoxResult.No Then Exit Sub
                 Else

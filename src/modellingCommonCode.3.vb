@@ -403,7 +403,7 @@ Partial Module modellingCommonCode
                 str.Append("Do you want to continue?")
                 ' Unattended runs log the warning and carry on. Only an interactive No stops
                 ' the load.
-                If gvRunMode = runmodes.interactive Then
+                If gvRunMode = RunMode.User Then
                     If topMostMsgBox(str.ToString, MessageBoxButtons.YesNo, MessageBoxIcon.Question, gvMsgBoxTitle) = MsgBoxResult.No Then
                         Return False
                     End If
@@ -439,7 +439,7 @@ Partial Module modellingCommonCode
             'this is a case where the Analyst HAS to have 2 hoops to jump through
             'there is already detailed info in the Appliance set possibly but nothing in the database
             'this is to handle what should be a VERY rare event
-            If keepOrRemoveDualStaffing = LoadApplianceDualStaffingOptions.ConfirmCurrentStaffing Then
+            If keepOrRemoveDualStaffing = LoadApplianceDualStaffingOptions.NotSet Then
                 str.Clear()
                 str.Append("The Vehicle-Shift mappings in this Appliance Request Set do not match the current Dual Staffing rules.")
                 str.Append(ControlChars.CrLf)
@@ -454,7 +454,7 @@ Partial Module modellingCommonCode
                 str.Append(ControlChars.CrLf)
                 str.Append(" - Cancel to cancel this model")
                 str.Append(ControlChars.CrLf)
-                If gvRunMode = runmodes.interactive Then
+                If gvRunMode = RunMode.User Then
                     Dim dr As MsgBoxResult = topMostMsgBox(str.ToString, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, gvMsgBoxTitle)
                     If dr = MsgBoxResult.Cancel Then
                         Return False

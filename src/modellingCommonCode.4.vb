@@ -121,7 +121,7 @@ Partial Module modellingCommonCode
                                             ' Optimise runs log every throw to the random
                                             ' availability table. Predict runs write only failed
                                             ' throws, and only to the audit file.
-                                            If _modelType = ModelType.Optimise Then
+                                            If _modelType = ModelType.Turnout Then
                                                 Dim sqlText As String = String.Format("INSERT INTO {0} (VehicleId, CheckTime, UnavailableUntil, Availability, CalcAvailability) VALUES ('{1}', {2}, {3}, {4}, {5})", _
                                                             _randomAvailabilityTable, A.AppId.ToString, TimeRequired, unavailableUntilDate, availabilityChance, diceThrow)
                                                 ExecuteSql(sqlText, True, 0)
@@ -136,7 +136,7 @@ Partial Module modellingCommonCode
                                             ' False sets only the watermark, so no new throw is
                                             ' made for this vehicle before unavailableUntilDate.
                                             itemAvailabilitiesWereToBeKept.Add(False)
-                                            If _modelType = ModelType.Optimise Then
+                                            If _modelType = ModelType.Turnout Then
                                                 Dim sqlText As String = String.Format("INSERT INTO {0} (VehicleId, CheckTime, Availability, CalcAvailability) VALUES ('{1}', {2}, {3}, {4})", _
                                                             _randomAvailabilityTable, A.AppId.ToString, TimeRequired, availabilityChance, diceThrow)
                                                 ExecuteSql(sqlText, True, 0)
@@ -216,7 +216,7 @@ Partial Module modellingCommonCode
                                 ' watermark call below.
                                 availabilityHit = True
                                 CheckVehiclePoolForVehicleAvailable = False
-                                If _modelType = ModelType.Optimise Then
+                                If _modelType = ModelType.Turnout Then
                                     Dim sqlText As String = String.Format("INSERT INTO {0} (VehicleId, CheckTime, UnavailableUntil, Availability, CalcAvailability) VALUES ('{1}', {2}, {3}, {4}, {5})", _
                                         _randomAvailabilityTable, A.AppId.ToString, TimeRequired, bookedUntilDate, availabilityChance, diceThrow)
                                     ExecuteSql(sqlText, True, 0)
@@ -228,7 +228,7 @@ Partial Module modellingCommonCode
                             Else
                                 availabilityHit = False
                                 CheckVehiclePoolForVehicleAvailable = True
-                                If _modelType = ModelType.Optimise Then
+                                If _modelType = ModelType.Turnout Then
                                     Dim sqlText As String = String.Format("INSERT INTO {0} (VehicleId, CheckTime, Availability, CalcAvailability) VALUES ('{1}', {2}, {3}, {4})", _
                                         _randomAvailabilityTable, A.AppId.ToString, TimeRequired, availabilityChance, diceThrow)
                                     ExecuteSql(sqlText, True, 0)

@@ -103,7 +103,7 @@ Partial Module modellingCommonCode
         If _generalPurposeVehicleClasses.Count = 0 Then
             ' Only Operational mode asks whether to continue without general purpose classes.
             ' Other modes log the fact and stop.
-            If gvRunMode = RunMode.Operational Then
+            If gvRunMode = RunMode.User Then
                 If topMostMsgBox("There are no general purpose vehicle classes set up in the database" & vbCrLf & vbCrLf & "Do you want to continue?", MessageBoxButtons.YesNo, MessageBoxIcon.Question, gvMsgBoxTitle) = MsgBoxResult.No Then
                     Exit Sub
                 End If
@@ -628,7 +628,7 @@ Partial Module modellingCommonCode
                             ' Classes not in the pool are skipped, with no row written and no
                             ' sub-view created.
                             Dim vehiclePoolType As Integer = CheckVehiclePoolForType(Appliances, CInt(vehicleClassId))
-                            If vehiclePoolType = VehiclePool.NotInPool Then Continue For
+                            If vehiclePoolType = 2 Then Continue For
 
                             Dim mph As Double = GetVehicleClassMph(Appliances, CInt(vehicleClassId))
                             Dim target1Time As Double = GetVehicleClassTarget1TimeFromPool(Appliances, Math.Abs(CInt(vehicleClassId)))

@@ -329,7 +329,7 @@ Partial Public Class wmWorkbook
                 ' names over 31 characters or duplicated within a workbook.
                 UusWorkSheet.Name = String.Format("S{0}-Base {1}", wbCount, _daySheetNameShort(index))
 
-                _compareUus_1(sqlCommand, UusWorkSheet, baseCaseStations, nonBaseCaseStations, wbCount, index)
+                _compareUus(sqlCommand, UusWorkSheet, baseCaseStations, nonBaseCaseStations, wbCount, index)
 
                 prevWorkSheet = UusWorkSheet
 

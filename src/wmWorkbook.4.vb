@@ -41,7 +41,7 @@ Partial Public Class wmWorkbook
         scenarioWs.Name = "Brigade"
         _writeCompareAttendanceMainHeader(scenarioWs, scenarios, scenarioRowCount, False, True)
         _writeCompareAttendanceColumnTitles(scenarioWs, scenarios.Count, scenarioRowCount, False, True)
-        _compareAttendanceTargetsCoalesced(sqlCommand, scenarioWs, scenarioRowCount, _baseCaseAttendanceTargets, _
+        _compareAttendanceTargetsCoalesced_1(sqlCommand, scenarioWs, scenarioRowCount, _baseCaseAttendanceTargets, _
                                   coalescedScenarioAttTargets, scenarios.Count)
         _writeCompareAttendanceBorders(scenarioWs, scenarios.Count, 1, scenarioRowCount - 1, False, True)
         scenarioWs.Columns.AutoFit()
