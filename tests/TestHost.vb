@@ -1,0 +1,99 @@
+Imports System.Globalization
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Talbenor.SIS.GisLink.Library
+
+''' <summary>
+''' The host as the tests see it: the plug-in installed in the Custom folder, one map document
+''' with its own profile, a fresh database per test, and the message boxes the jobs show, answered
+''' and recorded.
+''' </summary>
+Public Module TestHost
+    Private _installed As Boolean
+    Public ReadOnly Property Messages As New List(Of String)
+    Public Property Document As MapDocument
+    Public ReadOnly Property WorkFolder As String = Path.Combine(Path.GetTempPath(), "wm-tests")
+
+    ''' <summary>A fresh map document and database, opened as Data > Open would leave them.</summary>
+    Public Function Start(Optional withDatabase As Boolean = True) As MapModeller
+        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-GB")
+        If Not _installed Then
+            GisHost.Install(Path.Combine(Application.StartupPath, "TalbenorWorkloadModeller.dll"))
+            _installed = True
+        End If
+        Directory.CreateDirectory(WorkFolder)
+        Messages.Clear()
+        Document = New MapDocument("")
+        Dim app As New SisApplication(Document)
+        Answering(Sub() Activator.CreateInstance(GetType(Talbenor.WorkloadModeller.ClassWorkloadModeller), app))
+        Talbenor.WorkloadModeller.Globals.DatabaseName = ""
+        If withDatabase Then
+            Dim db = NewFile(".mdb")
+            File.Copy(Path.Combine(Application.StartupPath, "DatabaseTemplate.mdb"), db)
+            Document.SetProfile("WorkloadModeller::DatabaseName$", db)
+        End If
+        Return New MapModeller(Document)
+    End Function
+
+    Public Function NewFile(extension As String) As String
+        Return Path.Combine(WorkFolder, Guid.NewGuid().ToString("N") & extension)
+    End Function
+
+    ''' <summary>
+    ''' Runs an action that may show message boxes or modal dialogs: each one that opens is
+    ''' recorded in Messages and closed with the button named by answer (OK when none is given).
+    ''' </summary>
+    Public Sub Answering(action As Action, Optional answer As DialogResult = DialogResult.OK,
+                         Optional onDialog As Action(Of Form) = Nothing)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f In Application.OpenForms.Cast(Of Form).ToList()
+                    If f.GetType().Name = "MessageBoxForm" Then
+                        Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        Messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
+                        f.DialogResult = answer
+                        f.Close()
+                    ElseIf f.Modal AndAlso onDialog IsNot Nothing Then
+                        onDialog(f)
+                    End If
+                Next
+            End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>Shows a form modally as the ribbon handlers do, runs the steps inside it, then closes it.</summary>
+    Public Sub ShowAndDrive(form As Form, steps As Action)
+        AddHandler form.Shown, Sub()
+                                   Try
+                                       steps()
+                                   Finally
+                                       form.Close()
+                                   End Try
+                               End Sub
+        Answering(Sub() form.ShowDialog())
+    End Sub
+
+    Public Function Query(sql As String) As List(Of Object())
+        Dim rows As New List(Of Object())
+        Using cn As New SQLite.SQLiteConnection("Data Source=" & Talbenor.WorkloadModeller.Globals.DatabaseName),
+              cmd As New SQLite.SQLiteCommand(sql, cn)
+            cn.Open()
+            Using r = cmd.ExecuteReader()
+                While r.Read()
+                    Dim row(r.FieldCount - 1) As Object
+                    r.GetValues(row)
+                    rows.Add(row)
+                End While
+            End Using
+        End Using
+        Return rows
+    End Function
+End Module
