@@ -15,23 +15,23 @@ Public Module TestHost
     Public Property Document As MapDocument
     Public ReadOnly Property WorkFolder As String = Path.Combine(Path.GetTempPath(), "wm-tests")
 
-    ''' <summary>A fresh map document and database, opened as Data > Open would leave them.</summary>
+    ''' <summary>A fresh map document and database, as Data > New would leave them.</summary>
     Public Function Start(Optional withDatabase As Boolean = True) As MapModeller
         Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-GB")
         If Not _installed Then
             GisHost.Install(Path.Combine(Application.StartupPath, "TalbenorWorkloadModeller.dll"))
+            Answering(Sub() Activator.CreateInstance(GetType(Talbenor.WorkloadModeller.ClassWorkloadModeller), New SisApplication(New MapDocument(""))))
             _installed = True
         End If
         Directory.CreateDirectory(WorkFolder)
         Messages.Clear()
         Document = New MapDocument("")
-        Dim app As New SisApplication(Document)
-        Answering(Sub() Activator.CreateInstance(GetType(Talbenor.WorkloadModeller.ClassWorkloadModeller), app))
         Talbenor.WorkloadModeller.Globals.DatabaseName = ""
         If withDatabase Then
             Dim db = NewFile(".mdb")
             File.Copy(Path.Combine(Application.StartupPath, "DatabaseTemplate.mdb"), db)
             Document.SetProfile("WorkloadModeller::DatabaseName$", db)
+            Answering(Sub() Talbenor.WorkloadModeller.Globals.DatabaseOpen(New MapModeller(Document)))
         End If
         Return New MapModeller(Document)
     End Function
@@ -41,8 +41,8 @@ Public Module TestHost
     End Function
 
     ''' <summary>
-    ''' Runs an action that may show message boxes or modal dialogs: each one that opens is
-    ''' recorded in Messages and closed with the button named by answer (OK when none is given).
+    ''' Runs an action that may show message boxes or modal dialogs: each message box that opens
+    ''' is recorded in Messages and closed with answer; other modal forms go to onDialog.
     ''' </summary>
     Public Sub Answering(action As Action, Optional answer As DialogResult = DialogResult.OK,
                          Optional onDialog As Action(Of Form) = Nothing)
@@ -67,6 +67,24 @@ Public Module TestHost
             timer.Stop()
             timer.Dispose()
         End Try
+    End Sub
+
+    ''' <summary>Answers a file dialog: types the path as the file name and presses Save or Open.</summary>
+    Public Function FileDialogAnswer(fileName As String) As Action(Of Form)
+        Return Sub(f)
+                   If f.GetType().Name <> "DialogForm" Then Return
+                   f.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = fileName
+                   f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>Runs a ribbon handler of the plug-in with a new MapModeller, as a click would.</summary>
+    Public Sub Click(handler As String, Optional onDialog As Action(Of Form) = Nothing)
+        Dim plugin As Object = Nothing
+        Answering(Sub() plugin = Activator.CreateInstance(GetType(Talbenor.WorkloadModeller.ClassWorkloadModeller), New SisApplication(Document)))
+        Messages.Clear()
+        Dim method = plugin.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance)
+        Answering(Sub() method.Invoke(plugin, {Nothing, New SisClickArgs(New MapModeller(Document))}), DialogResult.OK, onDialog)
     End Sub
 
     ''' <summary>Shows a form modally as the ribbon handlers do, runs the steps inside it, then closes it.</summary>
