@@ -106,9 +106,10 @@ Public Module TestHost
             cn.Open()
             Using r = cmd.ExecuteReader()
                 While r.Read()
-                    Dim row(r.FieldCount - 1) As Object
-                    r.GetValues(row)
-                    rows.Add(row)
+                    ' Values as stored: a DATE column holds a day number, not text.
+                    rows.Add(Enumerable.Range(0, r.FieldCount).Select(
+                        Function(i) If(r.GetFieldAffinity(i) = SQLite.TypeAffinity.Double, r.GetDouble(i),
+                                    If(r.GetFieldAffinity(i) = SQLite.TypeAffinity.Null, Nothing, r.GetValue(i)))).ToArray())
                 End While
             End Using
         End Using

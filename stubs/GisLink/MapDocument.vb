@@ -342,9 +342,14 @@ Namespace Talbenor.SIS.GisLink.Library
                     While r.Read()
                         Dim it As New MapItem
                         For i = 0 To names.Length - 1
-                            Dim v = r.GetValue(i)
+                            Dim v As Object = Nothing
+                            Select Case r.GetFieldAffinity(i)
+                                Case TypeAffinity.Int64 : v = r.GetInt64(i)
+                                Case TypeAffinity.Double : v = r.GetDouble(i)
+                                Case TypeAffinity.Text : v = r.GetString(i)
+                            End Select
                             If names(i).EndsWith("@") AndAlso TypeOf v Is Double Then v = Date.FromOADate(v)
-                            it.Properties(MapItem.BareName(names(i))) = If(IsDBNull(v), Nothing, v)
+                            it.Properties(MapItem.BareName(names(i))) = v
                         Next
                         Dim x = it.GetValue(names(ds.XColumn).TrimEnd("&$#@".ToCharArray()) & "#")
                         Dim y = it.GetValue(names(ds.YColumn).TrimEnd("&$#@".ToCharArray()) & "#")

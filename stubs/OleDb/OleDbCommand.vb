@@ -189,8 +189,19 @@ Namespace Global.System.Data.OleDb
             Return _reader.IsDBNull(ordinal)
         End Function
 
+        ''' <summary>The value as SQLite stores it, before any conversion by declared type.</summary>
+        Friend Shared Function RawValue(reader As SQLiteDataReader, ordinal As Integer) As Object
+            Select Case reader.GetFieldAffinity(ordinal)
+                Case TypeAffinity.Null : Return DBNull.Value
+                Case TypeAffinity.Int64 : Return reader.GetInt64(ordinal)
+                Case TypeAffinity.Double : Return reader.GetDouble(ordinal)
+                Case TypeAffinity.Text : Return reader.GetString(ordinal)
+                Case Else : Return reader.GetValue(ordinal)
+            End Select
+        End Function
+
         Public Function GetValue(ordinal As Integer) As Object
-            Dim v = _reader.GetValue(ordinal)
+            Dim v = RawValue(_reader, ordinal)
             If Convert.IsDBNull(v) Then Return v
             Dim t = _types(ordinal)
             If Not t.HasValue Then

@@ -1,0 +1,80 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Talbenor.WorkloadModeller
+
+Public Class ImportTests
+    Public Shared ReadOnly DataFolder As String = Path.Combine(Application.StartupPath, "TestData")
+
+    ''' <summary>Two stations, then Data > Import of the test files, as a user runs it.</summary>
+    Public Shared Sub ImportTestData(mm As Talbenor.SIS.GisLink.Library.MapModeller)
+        Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S1', 'North', 1000, 1000, 0)")
+        Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S2', 'South', 5000, 5000, 0)")
+        Dim form As New frmLoadIncidentData(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.txtIncidentFile.Text = Path.Combine(DataFolder, "incidents.csv")
+                                        form.txtCalloutFile.Text = Path.Combine(DataFolder, "callouts.csv")
+                                        form.cmdImport.PerformClick()
+                                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ImportLoadsIncidentsCalloutsAndTheirReferenceRows()
+        Dim mm = TestHost.Start()
+        For Each kv In {"SetMobilised$=Yes", "MobilisedGap$=1.0", "SetInattendance$=Yes", "InAttendanceGap$=5", "SetReleasedFromIncidentStop$=Yes"}
+            TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::" & kv.Split("="c)(0), kv.Split("="c)(1))
+        Next
+        ImportTestData(mm)
+        Dim report = TestHost.Messages.Last()
+        Assert.True(report.StartsWith("4 incidents and 6 callouts imported"), report)
+        Assert.Contains("Incident line '1004,xx/03/2020", report)
+        Assert.Contains("station S9 is not in tblBases", report)
+        Assert.Contains("incident 9999: the incident is not in the database", report)
+        Assert.Equal({201001L, 201002L, 201003L, 201005L}, TestHost.Query("SELECT IncidentNo FROM tblIncidents ORDER BY IncidentNo").Select(Function(r) CLng(r(0))))
+        Assert.Equal("S1", TestHost.Query("SELECT OwningStation FROM tblIncidents WHERE IncidentNo = 201003").Single()(0))
+        Assert.Equal(2, TestHost.Query("SELECT * FROM tblAppliances a JOIN tblVehicleClasses c ON a.VehicleClass = c.VehicleClassPk WHERE c.VehicleClass = 'Pump'").Count)
+        Assert.Equal(2, TestHost.Query("SELECT * FROM tblIncidentTypeOriginal WHERE IncidentType IN ('FIRE', 'RTC')").Count)
+        ' The callout with no times: mobilised a minute after assignment, in attendance five after that,
+        ' released at the incident's stop.
+        Dim gaps = TestHost.Query("SELECT Assigned, Mobilised, InAttendance, Released, AssignedDayOfWeek, AssignedTime FROM tblIncidentApplianceAssociation WHERE IncidentNo = 201003").Single()
+        Dim assigned = New Date(2020, 3, 4, 2, 15, 0).ToOADate()
+        Assert.Equal(assigned, CDbl(gaps(0)), 6)
+        Assert.Equal(assigned + 1 / 1440, CDbl(gaps(1)), 6)
+        Assert.Equal(assigned + 6 / 1440, CDbl(gaps(2)), 6)
+        Assert.Equal(New Date(2020, 3, 4, 3, 0, 0).ToOADate(), CDbl(gaps(3)), 6)
+        Assert.Equal("Wednesday", gaps(4))
+        Assert.Equal(assigned - Math.Floor(assigned), CDbl(gaps(5)), 6)
+    End Sub
+
+    <Fact>
+    Public Sub IncidentNumbersFollowTheScheme()
+        TestHost.Start()
+        Dim day = New Date(2021, 6, 1).ToOADate()
+        Try
+            Globals.gvIncidentNumberScheme = "NONE"
+            Assert.Equal(77L, frmLoadIncidentData.MakeIncidentNo("77", day))
+            Globals.gvIncidentNumberScheme = "YY"
+            Assert.Equal(2177L, frmLoadIncidentData.MakeIncidentNo("77", day))
+            Globals.gvIncidentNumberScheme = "YYYY"
+            Assert.Equal(202177L, frmLoadIncidentData.MakeIncidentNo("77", day))
+            Globals.gvIncidentNumberScheme = "RETAIN"
+            Assert.Equal(1L, frmLoadIncidentData.MakeIncidentNo("A/77", day))
+            Assert.Equal(2L, frmLoadIncidentData.MakeIncidentNo("B/12", day))
+            Assert.Equal(1L, frmLoadIncidentData.MakeIncidentNo("A/77", day))
+        Finally
+            Globals.gvIncidentNumberScheme = "YY"
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalloutGapsAreFilledOnlyWhereChosenAndMissing()
+        Dim mm = TestHost.Start()
+        Dim form As New frmLoadIncidentData(mm)
+        Dim mobilised As Double? = Nothing, inAttendance As Double? = 10.5, released As Double? = Nothing
+        TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::SetReleased$", "Yes")
+        TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::ReleasedGap$", "30")
+        form.ApplyCalloutOptions(1, 10.0, mobilised, inAttendance, released)
+        Assert.False(mobilised.HasValue)
+        Assert.Equal(10.5, inAttendance.Value)
+        Assert.Equal(10.5 + 30 / 1440, released.Value, 9)
+    End Sub
+End Class
