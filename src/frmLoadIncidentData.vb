@@ -8,9 +8,6 @@ Imports Talbenor.SIS.GisLink.Library
 ''' </summary>
 Public Class frmLoadIncidentData
     Private sis As MapModeller
-    ''' <summary>Incident file fields, 1-based, before the owning station's own position.</summary>
-    Private Const IncidentFields As Integer = 8
-    Private Const CalloutFields As Integer = 7
     ''' <summary>Source incident number to IncidentNo, for the callouts of this import.</summary>
     Private ReadOnly _incidentNumbers As New Dictionary(Of String, Long)
     Private ReadOnly _problems As New List(Of String)
@@ -268,6 +265,14 @@ Public Class frmLoadIncidentData
                         If(released.HasValue, CObj(Int(released.Value)), Nothing),
                         If(released.HasValue, CObj(released.Value - Int(released.Value)), Nothing),
                         If(released.HasValue, dayName(released.Value), Nothing))
+                ' A vehicle is based where it was first deployed from.
+                Dim station = Field(record, 8)
+                If station <> "" AndAlso Not Exists("SELECT VehicleId FROM tblApplianceBaseAssociation WHERE VehicleId = ?", vehicleId) Then
+                    If Not Exists("SELECT BaseId FROM tblBases WHERE BaseId = ?", station) Then
+                        _problems.Add($"Callout {vehicleId}: station {station} is not in tblBases")
+                    End If
+                    Execute("INSERT INTO tblApplianceBaseAssociation (VehicleId, BaseId) VALUES (?, ?)", vehicleId, station)
+                End If
                 If gvIncidentNumberScheme = "RETAIN" Then
                     Execute("UPDATE tblIncidentApplianceAssociation SET OriginalIncidentNumber = ? WHERE IncidentNo = ? AND VehicleId = ?",
                             Field(record, 1), incidentNo, vehicleId)

@@ -47,16 +47,25 @@ Public Module TestHost
     Public Sub Answering(action As Action, Optional answer As DialogResult = DialogResult.OK,
                          Optional onDialog As Action(Of Form) = Nothing)
         Dim timer As New Timer With {.Interval = 50}
+        Dim dispatched As New HashSet(Of Form)
+        Dim started = DateTime.Now
         AddHandler timer.Tick,
             Sub()
                 For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                    If f.GetType().Name = "MessageBoxForm" Then
+                    If DateTime.Now - started > TimeSpan.FromSeconds(120) Then
+                        ' A dialog nobody answers would hang the run: close it and say so.
+                        Messages.Add("Timed out with " & f.Name & " open")
+                        f.Close()
+                    ElseIf f.GetType().Name = "MessageBoxForm" Then
+                        If Not dispatched.Add(f) Then Continue For
                         Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                         Messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
                         f.DialogResult = answer
                         f.Close()
-                    ElseIf f.Modal AndAlso onDialog IsNot Nothing Then
-                        onDialog(f)
+                    ElseIf f.Modal AndAlso onDialog IsNot Nothing AndAlso f.IsHandleCreated AndAlso dispatched.Add(f) Then
+                        ' Posted, so a dialog that opens another runs outside this tick.
+                        Dim target = f
+                        f.BeginInvoke(New Action(Sub() onDialog(target)))
                     End If
                 Next
             End Sub
@@ -88,15 +97,22 @@ Public Module TestHost
     End Sub
 
     ''' <summary>Shows a form modally as the ribbon handlers do, runs the steps inside it, then closes it.</summary>
-    Public Sub ShowAndDrive(form As Form, steps As Action)
+    Public Sub ShowAndDrive(form As Form, steps As Action, Optional onDialog As Action(Of Form) = Nothing,
+                            Optional answer As DialogResult = DialogResult.OK)
+        Dim failure As Exception = Nothing
         AddHandler form.Shown, Sub()
                                    Try
                                        steps()
+                                   Catch ex As Exception
+                                       failure = ex
                                    Finally
                                        form.Close()
                                    End Try
                                End Sub
-        Answering(Sub() form.ShowDialog())
+        Answering(Sub() form.ShowDialog(), answer, Sub(f)
+                                                       If f IsNot form AndAlso onDialog IsNot Nothing Then onDialog(f)
+                                                   End Sub)
+        If failure IsNot Nothing Then Throw New Exception("In " & form.Name & ": " & failure.Message, failure)
     End Sub
 
     Public Function Query(sql As String) As List(Of Object())

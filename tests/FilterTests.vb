@@ -1,0 +1,41 @@
+Imports System.Windows.Forms
+Imports Talbenor.WorkloadModeller
+
+Public Class FilterTests
+    ''' <summary>Checks the listed entries of a frmFilter dialog and saves them.</summary>
+    Private Shared Function Choose(ParamArray entries() As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim filter = TryCast(f, frmFilter)
+                   If filter Is Nothing Then Return
+                   For Each item As ListViewItem In filter.lvEntities.Items
+                       item.Checked = entries.Contains(item.Text)
+                   Next
+                   filter.cmdSave.PerformClick()
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub ATypeAndADateRangeLeaveJustThoseRowsAndAreKept()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        TestHost.Messages.Clear()
+        Dim form As New frmSetFilters(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.chkIncidentOriginal.Checked = True
+                                        form.cmdSetFilterIncidentOriginal.PerformClick()
+                                        form.dtpOnAfter.Value = New Date(2020, 3, 3)
+                                        form.chkDateOnAfter.Checked = True
+                                        form.dtpBefore.Value = New Date(2020, 3, 4)
+                                        form.chkDateBefore.Checked = True
+                                        form.cmdCheck.PerformClick()
+                                    End Sub, Choose("FIRE"), DialogResult.No)
+        Assert.StartsWith("The set filters applied to the historic data will return:" & vbCrLf & "1 Incident" & vbCrLf & "2 Callouts",
+                          TestHost.Messages.Last())
+        Dim again As New frmSetFilters(mm)
+        TestHost.ShowAndDrive(again, Sub()
+                                         Assert.True(again.chkIncidentOriginal.Checked)
+                                         Assert.Equal("FIRE", again.txtIncidentOriginal.Text)
+                                         Assert.Equal(New Date(2020, 3, 4), again.dtpBefore.Value.Date)
+                                     End Sub)
+    End Sub
+End Class
