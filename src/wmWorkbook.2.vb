@@ -285,7 +285,7 @@ Partial Public Class wmWorkbook
         ' Collect, wait for finalizers, then collect again, so the COM wrappers for the workbook,
         ' sheets and ranges used by the readers are released and the Excel process can exit. The
         ' workbook must be closed and Excel quit before this.
-        Marshal.FinalReleaseComObject(xlApp)
+        If Marshal.IsComObject(xlApp) Then Marshal.FinalReleaseComObject(xlApp)
         xlApp = Nothing
         GC.Collect()
         GC.WaitForPendingFinalizers()

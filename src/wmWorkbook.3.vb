@@ -281,7 +281,7 @@ Partial Public Class wmWorkbook
         excelApp.Quit()
         ' Excel keeps running until its COM object is released. The second GC.Collect reclaims
         ' wrappers freed by the finalizers run just before it.
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
+        If System.Runtime.InteropServices.Marshal.IsComObject(excelApp) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
         excelApp = Nothing
         GC.Collect()
         GC.WaitForPendingFinalizers()
@@ -352,7 +352,7 @@ Partial Public Class wmWorkbook
 
         'Now quit Excel
         excelApp.Quit()
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
+        If System.Runtime.InteropServices.Marshal.IsComObject(excelApp) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
         excelApp = Nothing
         GC.Collect()
         GC.WaitForPendingFinalizers()

@@ -64,7 +64,7 @@ Partial Public Class wmWorkbook
         oWb.Close()
         oWb = Nothing
         oXL.Quit()
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oXL)
+        If System.Runtime.InteropServices.Marshal.IsComObject(oXL) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oXL)
         ' Worksheets and ranges are not released one by one. Collecting, waiting for finalizers
         ' and collecting again frees their COM wrappers so the Excel process can exit.
         GC.Collect()

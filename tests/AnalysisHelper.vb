@@ -21,6 +21,6 @@ Public Class ResultsReader
     End Sub
 
     Public Function Sheet(name As String) As ClosedXML.Excel.IXLWorksheet
-        Return New ClosedXML.Excel.XLWorkbook(Workbook).Worksheet(name)
+        Return New ClosedXML.Excel.XLWorkbook(TestHost.LocalPath(Workbook)).Worksheet(name)
     End Function
 End Class

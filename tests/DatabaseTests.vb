@@ -21,7 +21,7 @@ Public Class DatabaseTests
     Public Sub OpeningAFileThatIsNotADatabaseIsReportedAndForgotten()
         TestHost.Start(False)
         Dim notDb = TestHost.NewFile(".mdb")
-        File.WriteAllText(notDb, "not a database")
+        File.WriteAllText(TestHost.LocalPath(notDb), "not a database")
         TestHost.Click("buttonDatabaseOpenClick", TestHost.FileDialogAnswer(notDb))
         Assert.StartsWith("Database could not be opened.", TestHost.Messages.Last())
         Assert.Equal("", Globals.DatabaseName)

@@ -5,8 +5,15 @@ Imports Talbenor.WorkloadModeller
 Public Class ImportTests
     Public Shared ReadOnly DataFolder As String = Path.Combine(Application.StartupPath, "TestData")
 
-    ''' <summary>Two stations, then Data > Import of the test files, as a user runs it.</summary>
+    ''' <summary>
+    ''' Two stations, then Data > Import of the test files, as a user runs it, with callout options
+    ''' that fill missing times: mobilised a minute after assignment, in attendance five minutes
+    ''' later, released at the incident's stop.
+    ''' </summary>
     Public Shared Sub ImportTestData(mm As Talbenor.SIS.GisLink.Library.MapModeller)
+        For Each kv In {"SetMobilised$=Yes", "MobilisedGap$=1.0", "SetInattendance$=Yes", "InAttendanceGap$=5", "SetReleasedFromIncidentStop$=Yes"}
+            TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::" & kv.Split("="c)(0), kv.Split("="c)(1))
+        Next
         Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S1', 'North', 1000, 1000, 0)")
         Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S2', 'South', 5000, 5000, 0)")
         Dim form As New frmLoadIncidentData(mm)
@@ -20,9 +27,6 @@ Public Class ImportTests
     <Fact>
     Public Sub ImportLoadsIncidentsCalloutsAndTheirReferenceRows()
         Dim mm = TestHost.Start()
-        For Each kv In {"SetMobilised$=Yes", "MobilisedGap$=1.0", "SetInattendance$=Yes", "InAttendanceGap$=5", "SetReleasedFromIncidentStop$=Yes"}
-            TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::" & kv.Split("="c)(0), kv.Split("="c)(1))
-        Next
         ImportTestData(mm)
         Dim report = TestHost.Messages.Last()
         Assert.True(report.StartsWith("4 incidents and 6 callouts imported"), report)

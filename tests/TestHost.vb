@@ -29,15 +29,20 @@ Public Module TestHost
         Talbenor.WorkloadModeller.Globals.DatabaseName = ""
         If withDatabase Then
             Dim db = NewFile(".mdb")
-            File.Copy(Path.Combine(Application.StartupPath, "DatabaseTemplate.mdb"), db)
+            File.Copy(Path.Combine(Application.StartupPath, "DatabaseTemplate.mdb"), LocalPath(db))
             Document.SetProfile("WorkloadModeller::DatabaseName$", db)
             Answering(Sub() Talbenor.WorkloadModeller.Globals.DatabaseOpen(New MapModeller(Document)))
         End If
         Return New MapModeller(Document)
     End Function
 
+    ''' <summary>A new file name in the work folder, written as the Windows path the plug-in expects.</summary>
     Public Function NewFile(extension As String) As String
-        Return Path.Combine(WorkFolder, Guid.NewGuid().ToString("N") & extension)
+        Return Path.Combine(WorkFolder, Guid.NewGuid().ToString("N") & extension).Replace("/"c, "\"c)
+    End Function
+
+    Public Function LocalPath(windowsPath As String) As String
+        Return windowsPath.Replace("\"c, "/"c)
     End Function
 
     ''' <summary>
@@ -117,7 +122,7 @@ Public Module TestHost
 
     Public Function Query(sql As String) As List(Of Object())
         Dim rows As New List(Of Object())
-        Using cn As New SQLite.SQLiteConnection("Data Source=" & Talbenor.WorkloadModeller.Globals.DatabaseName),
+        Using cn As New SQLite.SQLiteConnection("Data Source=" & LocalPath(Talbenor.WorkloadModeller.Globals.DatabaseName)),
               cmd As New SQLite.SQLiteCommand(sql, cn)
             cn.Open()
             Using r = cmd.ExecuteReader()

@@ -60,18 +60,83 @@ Namespace Global.System.Data.OleDb
                                     End Function)
             s = DayFirstDate.Replace(s, Function(m) Inv(ParseJetDate(m.Value.Trim("'"c), True).GetValueOrDefault()))
             s = QuotedTime.Replace(s, Function(m) Inv(ParseJetDate(m.Value.Trim("'"c), True).GetValueOrDefault()))
+            ' Jet's & joins text and takes Null as "": each operand is wrapped so SQLite's || does too.
+            s = AmpersandChain.Replace(s, Function(m) String.Join(" || ", Regex.Split(m.Value, "\s&\s").Select(Function(o) $"IFNULL({o.Trim()}, '')")))
             s = OutsideQuotes(s, Function(p)
                                      p = Regex.Replace(p, "\[(\w+)\.(\w+)\]", "[$1].[$2]")
-                                     p = Regex.Replace(p, "\s&\s", " || ")
                                      Return Regex.Replace(p, "\bDELETE\s+\*\s+FROM\b", "DELETE FROM", RegexOptions.IgnoreCase)
                                  End Function)
             s = Regex.Replace(s, "^DROP\s+INDEX\s+(\S+)\s+ON\s+\S+", "DROP INDEX IF EXISTS $1", Opt)
             s = TopToLimit(s)
+            If Regex.IsMatch(s, "^UPDATE\s", Opt) Then s = UpdateOverJoins(s)
             If Regex.IsMatch(s, "^(CREATE\s+TABLE|ALTER\s+TABLE\s+\S+\s+ADD)", Opt) Then
                 s = TextType.Replace(s, "$0 COLLATE NOCASE")
                 s = Regex.Replace(s, "\b(COUNTER|AUTOINCREMENT)\b", "INTEGER", RegexOptions.IgnoreCase)
             End If
             Return s
+        End Function
+
+        Private ReadOnly AmpersandChain As New Regex(
+            "(?:\[[^\]]+\]|'(?:[^']|'')*'|[\w.]+)(?:\s&\s(?:\[[^\]]+\]|'(?:[^']|'')*'|[\w.]+))+")
+
+        ''' <summary>Positions of the top-level (outside brackets, quotes and parentheses) matches of a word.</summary>
+        Private Function TopLevel(s As String, pattern As String) As List(Of Integer)
+            Dim result As New List(Of Integer)
+            Dim depth = 0, quoted = False, bracket = False
+            For p = 0 To s.Length - 1
+                Dim c = s(p)
+                If c = "'"c AndAlso Not bracket Then quoted = Not quoted
+                If quoted Then Continue For
+                If c = "["c Then bracket = True
+                If c = "]"c Then bracket = False
+                If bracket Then Continue For
+                If c = "("c Then depth += 1
+                If c = ")"c Then depth -= 1
+                If depth = 0 AndAlso Regex.Match(s.Substring(p), "^" & pattern, RegexOptions.IgnoreCase).Success Then result.Add(p)
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Jet's UPDATE over joined tables ("UPDATE (a INNER JOIN b ON ...) SET a.x = b.y") becomes an
+        ''' UPDATE of the target table whose values come from the same joins for the same row; rows
+        ''' the joins leave out are not updated. A qualified SET target loses its table name.
+        ''' </summary>
+        Private Function UpdateOverJoins(s As String) As String
+            Dim setAt = TopLevel(s, "\sSET\s")
+            If setAt.Count = 0 Then Return s
+            Dim source = s.Substring(6, setAt(0) - 6).Trim()
+            Dim rest = s.Substring(setAt(0) + 5)
+            Dim whereAt = TopLevel(rest, "\sWHERE\s")
+            Dim where = If(whereAt.Count > 0, rest.Substring(whereAt(0) + 7), "")
+            Dim assignments = If(whereAt.Count > 0, rest.Substring(0, whereAt(0)), rest)
+            Dim items As New List(Of String)
+            Dim start = 0
+            For Each comma In TopLevel(assignments, ",")
+                items.Add(assignments.Substring(start, comma - start))
+                start = comma + 1
+            Next
+            items.Add(assignments.Substring(start))
+            Dim target As String = Nothing
+            Dim sets As New List(Of KeyValuePair(Of String, String))
+            For Each item In items
+                Dim m = Regex.Match(item, "^\s*(?:(\[[^\]]+\]|\w+)\.)?(\[[^\]]+\]|\w+)\s*=\s*(.*)$", RegexOptions.Singleline)
+                If Not m.Success Then Return s
+                If m.Groups(1).Success Then target = m.Groups(1).Value
+                sets.Add(New KeyValuePair(Of String, String)(m.Groups(2).Value, m.Groups(3).Value.Trim()))
+            Next
+            If Not Regex.IsMatch(source, "\bJOIN\b", RegexOptions.IgnoreCase) Then
+                Return $"UPDATE {source} SET {String.Join(", ", sets.Select(Function(kv) $"{kv.Key} = {kv.Value}"))}" &
+                    If(where = "", "", " WHERE " & where)
+            End If
+            If target Is Nothing Then Return s
+            ' Inside nested joins SQLite hides rowid, so the target table brings it as a column.
+            source = Regex.Replace(source, "(^|\(|\bJOIN\s)\s*" & Regex.Escape(target) & "(?=\s|\))",
+                                   $"$1 (SELECT rowid AS JetRowId, * FROM {target}) AS {target}", RegexOptions.IgnoreCase)
+            Dim match = $"{target}.JetRowId = UpdatedRow.rowid" & If(where = "", "", $" AND ({where})")
+            Return $"UPDATE {target} AS UpdatedRow SET " &
+                String.Join(", ", sets.Select(Function(kv) $"{kv.Key} = (SELECT {kv.Value} FROM {source} WHERE {match})")) &
+                $" WHERE EXISTS (SELECT 1 FROM {source} WHERE {match})"
         End Function
 
         ''' <summary>SELECT TOP n ... becomes SELECT ... LIMIT n, at the end of that SELECT's own scope.</summary>

@@ -1,0 +1,76 @@
+Imports System.Windows.Forms
+Imports Talbenor.WorkloadModeller
+
+Public Class AttendanceTests
+    ''' <summary>Incident categories with targets: fires 8 minutes for the first appliance and 10 for the second, road 10.</summary>
+    Public Shared Sub SetTargets()
+        Globals.ExecuteSql("INSERT INTO tblIncidentCategories (IncidentCategoryPk, IncidentCategoryType, SortOrder) VALUES (1, 'Fire', 1)")
+        Globals.ExecuteSql("INSERT INTO tblIncidentCategories (IncidentCategoryPk, IncidentCategoryType, SortOrder) VALUES (2, 'Road', 2)")
+        Globals.ExecuteSql("UPDATE tblIncidentTypeOriginal SET IncidentCategory = 1 WHERE IncidentType = 'FIRE'")
+        Globals.ExecuteSql("UPDATE tblIncidentTypeOriginal SET IncidentCategory = 2 WHERE IncidentType = 'RTC'")
+        Globals.ExecuteSql("INSERT INTO tblIncidentResponseTimes VALUES (1, 1, 8, 'Absolute')")
+        Globals.ExecuteSql("INSERT INTO tblIncidentResponseTimes VALUES (1, 2, 10, 'Absolute')")
+        Globals.ExecuteSql("INSERT INTO tblIncidentResponseTimes VALUES (2, 1, 10, 'Absolute')")
+    End Sub
+
+    Public Shared Function Analyse(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional stations As Boolean = False) As ResultsReader
+        Dim results As New ResultsReader
+        Dim form As New frmAttendance(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.rbIncidentType.Checked = True
+                                        form.CheckBoxStation.Checked = stations
+                                        form.cbTable.SelectedItem = "Historic Data"
+                                        form.cmdCalculate.PerformClick()
+                                    End Sub, AddressOf results.OnDialog)
+        Return results
+    End Function
+
+    Private Shared Function Row(sheet As ClosedXML.Excel.IXLWorksheet, r As Integer, columns As Integer) As String
+        Return String.Join("|", Enumerable.Range(1, columns).Select(Function(c) sheet.Cell(r, c).GetFormattedString()))
+    End Function
+
+    <Fact>
+    Public Sub IncidentCategoryTargetsGiveCountsInTargetAndMeans()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        SetTargets()
+        Dim results = Analyse(mm, True)
+        ' Fire: first appliances in 6 and 6 minutes (target 8), the second in 12 (target 10); road: 8 (target 10).
+        Dim sheet = results.Sheet("Results")
+        Assert.Equal("Brigade|Fire|1|8|2|2|100", Row(sheet, 2, 7))
+        Assert.Equal("Brigade|Fire|2|10|1|0|0", Row(sheet, 3, 7))
+        Assert.Equal("Brigade|Road|1|10|1|1|100", Row(sheet, 4, 7))
+        Assert.Equal(6 / 1440, sheet.Cell(2, 8).Value.GetTimeSpan().TotalDays, 6)
+        Assert.Equal(12 / 1440, sheet.Cell(3, 8).Value.GetTimeSpan().TotalDays, 6)
+        ' By station: S2's pump was second at incident 1001 and first at 1002.
+        Dim stationRows = results.Rows.Where(Function(r) r(0) = "S2").Select(Function(r) String.Join("|", r.Take(6)))
+        Assert.Contains("S2|Fire|2|10|1|0", stationRows)
+        Assert.Contains("S2|Road|1|10|1|1", stationRows)
+        Assert.Equal("Analysis of attendance by Incident Category targets", results.Sheet("Title").Cell(1, 1).GetString())
+    End Sub
+
+    <Fact>
+    Public Sub ComparisonOfTwoAnalysesWritesTheDifferences()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        SetTargets()
+        Dim baseCase = Analyse(mm).Workbook
+        Globals.ExecuteSql("UPDATE tblIncidentResponseTimes SET ResponseTime = 15 WHERE IncidentCategoryPk = 1 AND VehicleArrivalPosition = 2")
+        Dim scenario = Analyse(mm).Workbook
+        Dim output = TestHost.NewFile(".xlsx")
+        Dim answers As New Queue(Of String)({baseCase, scenario, output})
+        Dim form As New FormCompareWorkbooks(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.ButtonBrowseBaseCase.PerformClick()
+                                        form.ButtonBrowseScenario.PerformClick()
+                                        form.ButtonAddScenario.PerformClick()
+                                        form.ButtonCompare.PerformClick()
+                                    End Sub, Sub(f) If f.GetType().Name = "DialogForm" Then TestHost.FileDialogAnswer(answers.Dequeue())(f))
+        Assert.Equal("Comparison completed", String.Join("|", TestHost.Messages.Skip(1)))
+        Dim brigade = New ClosedXML.Excel.XLWorkbook(TestHost.LocalPath(output)).Worksheet("Brigade")
+        ' The second fire appliance now meets its 15 minute target; the totals are Excel's sums.
+        Assert.Equal("Brigade|Fire|2|10|1|0|0.00%|12:00|15|1|0|1|1|100.00%", Row(brigade, 5, 14))
+        Assert.Equal("Brigade|All targets|||4|3|75.00%|08:00||4|0|4|1|100.00%", Row(brigade, 7, 14))
+        Assert.Equal("Brigade|Total|||5|||||5|0|||", Row(brigade, 9, 14))
+    End Sub
+End Class
