@@ -118,12 +118,17 @@ Namespace Microsoft.Office.Interop.Excel
                     cell.FormulaA1 = s.Substring(1)
                 ElseIf s.StartsWith("'") Then
                     cell.Value = s.Substring(1)
-                ElseIf Double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then
+                ElseIf Double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, number) AndAlso Not Double.IsNaN(number) AndAlso
+                    Not Double.IsInfinity(number) Then
                     cell.Value = number
                 ElseIf m.Success Then
+                    ' A time typed in becomes a day fraction shown as a time, as Excel formats it.
                     Dim days = If(m.Groups(1).Success, Double.Parse(m.Groups(1).Value), 0)
                     Dim seconds = If(m.Groups(4).Success, Double.Parse(m.Groups(4).Value, CultureInfo.InvariantCulture), 0)
                     cell.Value = days + (CInt(m.Groups(2).Value) * 3600 + CInt(m.Groups(3).Value) * 60 + seconds) / 86400
+                    If cell.Style.NumberFormat.Format = "" AndAlso cell.Style.NumberFormat.NumberFormatId = 0 Then
+                        cell.Style.NumberFormat.Format = If(m.Groups(4).Success, "h:mm:ss", "h:mm")
+                    End If
                 Else
                     cell.Value = s
                 End If
@@ -131,6 +136,8 @@ Namespace Microsoft.Office.Interop.Excel
                 cell.Value = CBool(value)
             ElseIf TypeOf value Is Date Then
                 cell.Value = CDate(value).ToOADate()
+            ElseIf Double.IsNaN(CDbl(value)) OrElse Double.IsInfinity(CDbl(value)) Then
+                cell.Value = CDbl(value).ToString(CultureInfo.InvariantCulture)
             Else
                 cell.Value = CDbl(value)
             End If
