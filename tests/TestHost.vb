@@ -57,7 +57,7 @@ Public Module TestHost
         AddHandler timer.Tick,
             Sub()
                 For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                    If DateTime.Now - started > TimeSpan.FromSeconds(120) Then
+                    If DateTime.Now - started > TimeSpan.FromSeconds(30) Then
                         ' A dialog nobody answers would hang the run: close it and say so.
                         Messages.Add("Timed out with " & f.Name & " open")
                         f.Close()
