@@ -382,6 +382,7 @@ Public Class ClassWorkloadModeller
             MsgBox($"{gvBranding} requires a Map Modeller Licence", MsgBoxStyle.Information, gvMsgBoxTitle)
             Exit Sub
         End If
+        gvRunMode = RunMode.User
         Dim formData = New FormExport(e.MapModeller)
         formData.StartPosition = FormStartPosition.CenterScreen
         formData.ShowDialog()

@@ -64,7 +64,7 @@ Public Class FormExport
             RadioButtonExportAttendanceAnalysis.Checked = True
         End If
 
-        If _sis.GetProfileStr("WorkloadModeller::Analysis::AttendanceCalculation$", "LifeRisk") = "LifeRisk" Then
+        If _sis.GetProfileStr("WorkloadModeller::Export::Attendance$", "LifeRisk") = "LifeRisk" Then
             RadioButtonLifeRisk.Checked = True
         Else
             RadioButtonIncidentCategories.Checked = True
@@ -203,7 +203,7 @@ Public Class FormExport
     Private Sub RadioButtonIncidentCategories_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles RadioButtonLifeRisk.CheckedChanged, RadioButtonIncidentCategories.CheckedChanged
         ' The choice is only saved when the analysis calculation key is not "Standard". A missing
         ' key reads as "Standard", so nothing is saved then.
-        If _sis.GetProfileStr("WorkloadModeller::Analysis::AttendanceCalculation$", "Standard") <> "Standard" Then
+        If _sis.GetProfileStr("WorkloadModeller::Export::Attendance$", "LifeRisk") <> "Standard" Then
             If RadioButtonIncidentCategories.Checked Then
                 _sis.SetProfileStr("WorkloadModeller::Export::Attendance$", "IncidentCategory")
             Else

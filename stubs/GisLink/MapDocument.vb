@@ -348,7 +348,7 @@ Namespace Talbenor.SIS.GisLink.Library
                                 Case TypeAffinity.Double : v = r.GetDouble(i)
                                 Case TypeAffinity.Text : v = r.GetString(i)
                             End Select
-                            If names(i).EndsWith("@") AndAlso TypeOf v Is Double Then v = Date.FromOADate(v)
+                            If names(i).EndsWith("@") AndAlso (TypeOf v Is Double OrElse TypeOf v Is Long) Then v = Date.FromOADate(CDbl(v))
                             it.Properties(MapItem.BareName(names(i))) = v
                         Next
                         Dim x = it.GetValue(names(ds.XColumn).TrimEnd("&$#@".ToCharArray()) & "#")

@@ -1,0 +1,42 @@
+Imports System.IO
+Imports Talbenor.WorkloadModeller
+
+Public Class ExportTests
+    Private Shared Function Export(mm As Talbenor.SIS.GisLink.Library.MapModeller, extension As String) As String
+        Dim output = TestHost.NewFile(extension)
+        Dim form As New FormExport(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.RadioButtonExportCallouts.Checked = True
+                                        form.cbTable.SelectedItem = "Historic Data"
+                                        form.ButtonExport.PerformClick()
+                                    End Sub, TestHost.FileDialogAnswer(output))
+        Return TestHost.LocalPath(output)
+    End Function
+
+    <Fact>
+    Public Sub CalloutsExportToCsvAndWorkbookOneRowEach()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        Dim lines = File.ReadAllLines(Export(mm, ".csv"))
+        Assert.Equal(6, lines.Length)
+        Assert.StartsWith("IncidentNo,VehicleId,Assigned,Mobilised,InAttendance,Released,AssignedDate", lines(0))
+        Dim rescue = lines.Single(Function(l) l.Contains("S2R1"))
+        Assert.StartsWith("201002,""S2R1"",03/03/2020 14:30:00,03/03/2020 14:32:00,03/03/2020 14:45:00,03/03/2020 14:59:00,03/03/2020", rescue)
+        Assert.EndsWith(",""Rescue"",""S2"",5000,5000", rescue)
+        Dim sheet = New ClosedXML.Excel.XLWorkbook(Export(mm, ".xlsx")).Worksheet(1)
+        Assert.Equal(6, sheet.RangeUsed().RowCount())
+        Assert.Equal("S1P1", sheet.Cell(2, 2).GetString())
+        Assert.Equal("Export complete", TestHost.Messages.Last())
+    End Sub
+
+    <Fact>
+    Public Sub TheTargetChoiceIsKeptForTheNextExport()
+        Dim mm = TestHost.Start()
+        Dim form As New FormExport(mm)
+        TestHost.ShowAndDrive(form, Sub() form.RadioButtonIncidentCategories.Checked = True)
+        Dim again As New FormExport(mm)
+        Dim kept As Boolean
+        TestHost.ShowAndDrive(again, Sub() kept = again.RadioButtonIncidentCategories.Checked)
+        Assert.True(kept)
+    End Sub
+End Class
