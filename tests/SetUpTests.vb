@@ -51,3 +51,27 @@ Public Class SetUpTests
         Assert.Equal({"tblSST_Copied"}, TestHost.Query("SELECT TableName FROM tblStationSetTables").Select(Function(r) CStr(r(0))))
     End Sub
 End Class
+
+Public Class ShiftTests
+    <Fact>
+    Public Sub ShiftSystemWithDayAndNightElementsIsStoredAndADuplicateRefused()
+        Dim mm = TestHost.Start()
+        For Each name In {"Days", "Days"}
+            Dim form As New FormShift("", "")
+            TestHost.ShowAndDrive(form, Sub()
+                                            form.TextBoxShiftName.Text = name
+                                            form.DataGridViewShiftElements.Rows.Add("Monday", "07:00:00", "19:00:00", 100, 2)
+                                            form.DataGridViewShiftElements.Rows.Add("Monday", "19:00:00", "23:59:59", 50, 5)
+                                            form.ButtonCreate.PerformClick()
+                                        End Sub)
+        Next
+        Assert.Equal({"Days already exists"}, TestHost.Messages)
+        Dim elements = TestHost.Query("SELECT ShiftElementDayOfWeek, ShiftElementStart, ShiftElementEnd, ShiftElementAvailability, ShiftElementReactionTime " &
+                                      "FROM tblShiftSystems s JOIN tblShiftSystemElements e ON s.ShiftId = e.ShiftId WHERE ShiftName = 'Days' ORDER BY pk")
+        Assert.Equal(2, elements.Count)
+        Assert.Equal("Monday", elements(0)(0))
+        Assert.Equal(7 / 24, CDbl(elements(0)(1)), 6)
+        Assert.Equal(19 / 24, CDbl(elements(0)(2)), 6)
+        Assert.Equal(50L, elements(1)(3))
+    End Sub
+End Class

@@ -129,8 +129,14 @@ Public Module TestHost
                 While r.Read()
                     ' Values as stored: a DATE column holds a day number, not text.
                     rows.Add(Enumerable.Range(0, r.FieldCount).Select(
-                        Function(i) If(r.GetFieldAffinity(i) = SQLite.TypeAffinity.Double, r.GetDouble(i),
-                                    If(r.GetFieldAffinity(i) = SQLite.TypeAffinity.Null, Nothing, r.GetValue(i)))).ToArray())
+                        Function(i) As Object
+                            Select Case r.GetFieldAffinity(i)
+                                Case SQLite.TypeAffinity.Double : Return r.GetDouble(i)
+                                Case SQLite.TypeAffinity.Int64 : Return r.GetInt64(i)
+                                Case SQLite.TypeAffinity.Text : Return r.GetString(i)
+                                Case Else : Return Nothing
+                            End Select
+                        End Function).ToArray())
                 End While
             End Using
         End Using
