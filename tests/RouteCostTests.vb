@@ -1,0 +1,71 @@
+Imports System.Windows.Forms
+Imports Talbenor.SIS.GisLink.Library
+Imports Talbenor.WorkloadModeller
+
+Public Class RouteCostTests
+    ''' <summary>A small road network on the map: two links through nodes near both stations and the incidents.</summary>
+    Private Shared Sub AddNetwork(document As MapDocument)
+        Dim ds = document.NewDataset("AInternalDts")
+        document.InsertOverlay("Roads", document.Overlays.Count, ds)
+        Dim points = {New Double() {1000, 1000}, New Double() {1200, 900}, New Double() {5000, 5000}, New Double() {4800, 5100}}
+        For Each p In points
+            Dim node As New MapItem With {.ItemClass = "Node"}
+            node.Geometry.Add(New List(Of Double()) From {New Double() {p(0), p(1), 0}})
+            ds.Add(node)
+        Next
+        For i = 1 To points.Length - 1
+            Dim link As New MapItem With {.ItemClass = "Link"}
+            link.Geometry.Add(New List(Of Double()) From {New Double() {points(i - 1)(0), points(i - 1)(1), 0}, New Double() {points(i)(0), points(i)(1), 0}})
+            ds.Add(link)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RouteCostsAreStoredForEachStationAndIncident()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        AddNetwork(TestHost.Document)
+        TestHost.Messages.Clear()
+        Dim costs = IO.Path.Combine(TestHost.WorkFolder, Guid.NewGuid().ToString("N") & ".sqlite")
+        Dim form As New frmStoredCostsCreateDb(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.ButtonCreateDatabase.PerformClick()
+                                        form.TabControl1.SelectedTab = form.TabPageRoutingFormula
+                                        form.ButtonAddFormula.PerformClick()
+                                        form.TabControl1.SelectedTab = form.TabPageCalculate
+                                        form.ButtonCalculate.PerformClick()
+                                    End Sub, Sub(f)
+                                                 If f.GetType().Name = "DialogForm" Then TestHost.FileDialogAnswer(costs)(f)
+                                                 Dim formula = TryCast(f, frmStoredCostsFormula)
+                                                 If formula IsNot Nothing Then
+                                                     formula.TextBoxFormulaName.Text = "Distance"
+                                                     formula.TextBoxFormula.Text = "_length#"
+                                                     formula.ButtonOk.PerformClick()
+                                                 End If
+                                             End Sub)
+        Assert.Equal("Route Cost calculation is complete", TestHost.Messages.Last())
+        Dim rows As New List(Of String)
+        Using cn As New SQLite.SQLiteConnection("Data Source=" & costs), cmd As New SQLite.SQLiteCommand("SELECT * FROM tblRouteCosts ORDER BY 1, 2", cn)
+            cn.Open()
+            Using r = cmd.ExecuteReader()
+                While r.Read()
+                    rows.Add($"{r(0)}|{r(1)}|{r(2)}|{Math.Round(CDbl(r(3)), 1)}")
+                End While
+            End Using
+        End Using
+        ' One cost per station and incident for the one expression: the straight-line length.
+        Assert.Equal({"S1|201001|1|0", "S1|201002|1|5656.9", "S1|201003|1|223.6", "S1|201005|1|5590.2",
+                      "S2|201001|1|5656.9", "S2|201002|1|0", "S2|201003|1|5590.2", "S2|201005|1|223.6"}, rows)
+    End Sub
+
+    <Fact>
+    Public Sub AnExpressionWithoutANameIsRefused()
+        Dim mm = TestHost.Start()
+        Dim form As New frmStoredCostsFormula(New frmStoredCostsCreateDb(mm))
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.TextBoxFormula.Text = "_length#"
+                                        form.ButtonOk.PerformClick()
+                                    End Sub)
+        Assert.Equal({"Both the expression and its name must be entered"}, TestHost.Messages)
+    End Sub
+End Class
