@@ -38,4 +38,21 @@ Public Class FilterTests
                                          Assert.Equal(New Date(2020, 3, 4), again.dtpBefore.Value.Date)
                                      End Sub)
     End Sub
+
+    <Fact>
+    Public Sub TheSpatialMaskIncludesTheIncidentsInsideTheSelectedArea()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        ' The user has selected an area round station S1's incidents on the map.
+        Dim area As New Talbenor.SIS.GisLink.Library.MapItem With {.ItemClass = "Area"}
+        area.Geometry.Add(New List(Of Double()) From {New Double() {800, 700, 0}, New Double() {1400, 700, 0},
+                                                       New Double() {1400, 1200, 0}, New Double() {800, 1200, 0}})
+        TestHost.Document.Selection.Add(area)
+        TestHost.Messages.Clear()
+        Dim form As New frmSetFilters(mm)
+        TestHost.ShowAndDrive(form, Sub() form.cmdSetSpatialFilter.PerformClick())
+        Assert.StartsWith("In the historic data..." & vbCrLf & "2 are included by the mask, and" & vbCrLf & "2", TestHost.Messages.Last())
+        Assert.Equal({"201001|-1", "201002|0", "201003|-1", "201005|0"},
+                     TestHost.Query("SELECT IncidentNo, SpatiallyIncluded FROM tblIncidents ORDER BY IncidentNo").Select(Function(r) r(0) & "|" & r(1)))
+    End Sub
 End Class
