@@ -585,7 +585,13 @@ Namespace Talbenor.SIS.GisLink.Library
         Public Sub CreateHotSpotGrid(list As String, s As String, a As Integer, b As Integer, c As Integer, d As Integer,
                                      cellSize As Double, originX As Double, originY As Double, originZ As Double,
                                      bandwidthX As Double, bandwidthY As Double, e As Integer)
+            ' The grid itself is not computed; it becomes the current item with the range of its cell values.
             Record($"HotSpotGrid {list} {cellSize}")
+            Dim grid As New MapItem With {.ItemClass = "Grid"}
+            grid.Geometry.Add(New List(Of Double()) From {New Double() {originX, originY, originZ}})
+            grid.Properties("_MinGridVal") = 0.0
+            grid.Properties("_MaxGridVal") = CDbl(GetListSize(list))
+            Document.Current = DefaultDataset().Add(grid)
         End Sub
 
         Public Sub CreateReliefTheme(colours As String)
