@@ -18,8 +18,8 @@ Public Class MoreSetUpTests
                                   station.TextBoxMaxAppliances.Text = "2"
                                   station.cmdSave.PerformClick()
                               End Sub)
-        Dim station = TestHost.Query("SELECT BaseName, Easting, Northing, MaxAppliances FROM tblBases WHERE BaseId = 'S3'").Single()
-        Assert.Equal("East|3000|3500|2", String.Join("|", station))
+        Dim stored = TestHost.Query("SELECT BaseName, Easting, Northing, MaxAppliances FROM tblBases WHERE BaseId = 'S3'").Single()
+        Assert.Equal("East|3000|3500|2", String.Join("|", stored))
     End Sub
 
     <Fact>
