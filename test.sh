@@ -20,4 +20,4 @@ trap 'kill $xvfb_pid 2>/dev/null || true' EXIT
 sleep 1
 export DISPLAY=:$display
 cd bin
-mono xunit.console.exe TalbenorWorkloadModeller.Tests.dll -parallel none -noshadow "$@"
+mono xunit.console.exe TalbenorWorkloadModeller.Tests.dll -parallel none -noappdomain "$@"

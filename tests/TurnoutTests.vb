@@ -35,8 +35,11 @@ Public Class TurnoutTests
                                              resources.cmdCreateRSSet.PerformClick()
                                          End Sub)
         ' Pumps go to every incident type: a general-purpose class.
-        Globals.ExecuteSql("INSERT INTO tblVehicleIncidentAssociation (VehicleClassPk, OriginalIncidentType) " &
-                           "SELECT VehicleClassPk, '*' FROM tblVehicleClasses WHERE VehicleClass = 'Pump'")
+        Dim mapping As New FormVehicleIncidentMapping(mm)
+        TestHost.ShowAndDrive(mapping, Sub()
+                                           mapping.DataGridViewElements.Rows.Add("Pump", "*")
+                                           mapping.ButtonSave.PerformClick()
+                                       End Sub)
         Dim requests As New frmApplianceRequestSets(mm)
         TestHost.ShowAndDrive(requests, Sub()
                                             requests.txtTableName.Text = "March"
