@@ -22,22 +22,25 @@ Public Class MoreSetUpTests
         Assert.Equal("East|3000|3500|2", String.Join("|", stored))
     End Sub
 
+    ''' <summary>Makes a named period of one element through FormNamedPeriod.</summary>
+    Public Shared Sub MakePeriod(name As String, start As String, finish As String, days As String())
+        Dim form As New FormNamedPeriod()
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.TextBoxName.Text = name
+                                        Dim row = form.DataGridViewElements.Rows(form.DataGridViewElements.Rows.Add())
+                                        row.Cells("startTime").Value = start
+                                        row.Cells("endTime").Value = finish
+                                        For Each d In {"chkMonday", "chkTuesday", "chkWednesday", "chkThursday", "chkFriday", "chkSaturday", "chkSunday"}
+                                            row.Cells(d).Value = days.Contains(d)
+                                        Next
+                                        form.ButtonCreate.PerformClick()
+                                    End Sub)
+    End Sub
+
     <Fact>
     Public Sub NamedPeriodIsStoredWithItsDaysAndTimes()
         Dim mm = TestHost.Start()
-        Dim form As New FormNamedPeriod()
-        TestHost.ShowAndDrive(form, Sub()
-                                        form.TextBoxName.Text = "WeekdayDay"
-                                        Dim row = form.DataGridViewElements.Rows(form.DataGridViewElements.Rows.Add())
-                                        row.Cells("startTime").Value = "08:00:00"
-                                        row.Cells("endTime").Value = "18:00:00"
-                                        For Each d In {"chkMonday", "chkTuesday", "chkWednesday", "chkThursday", "chkFriday"}
-                                            row.Cells(d).Value = True
-                                        Next
-                                        row.Cells("chkSaturday").Value = False
-                                        row.Cells("chkSunday").Value = False
-                                        form.ButtonCreate.PerformClick()
-                                    End Sub)
+        MakePeriod("WeekdayDay", "08:00:00", "18:00:00", {"chkMonday", "chkTuesday", "chkWednesday", "chkThursday", "chkFriday"})
         Dim element = TestHost.Query("SELECT Days, StartTime, EndTime FROM tblNamedPeriods p JOIN tblNamedPeriodElements e ON p.entPK = e.entPK WHERE entName = 'WeekdayDay'").Single()
         Assert.Equal("MTWhF", element(0))
         Assert.Equal(8 / 24, CDbl(element(1)), 6)

@@ -1,0 +1,57 @@
+Imports System.Windows.Forms
+Imports Talbenor.WorkloadModeller
+
+Public Class RuleTests
+    <Fact>
+    Public Sub DeploymentRuleIsTestedAgainstTheIncidentsAndStored()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        MoreSetUpTests.MakePeriod("Always", "00:00:00", "23:59:59", {"chkMonday", "chkTuesday", "chkWednesday", "chkThursday", "chkFriday", "chkSaturday", "chkSunday"})
+        TestHost.Messages.Clear()
+        Dim coverage As New List(Of String)
+        Dim form As New FormDeploymentRule(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.TextBoxName.Text = "TwoPumpsToFires"
+                                        Dim row = form.DataGridViewElements.Rows(form.DataGridViewElements.Rows.Add())
+                                        row.Cells("cbIncidentType").Value = "FIRE"
+                                        row.Cells("cbPropertyType").Value = "House"
+                                        row.Cells("cbNamedPeriod").Value = "Always"
+                                        row.Cells("cbApplianceClass").Value = "Pump"
+                                        row.Cells("textNumberAppliances").Value = "2"
+                                        form.ButtonTest.PerformClick()
+                                        form.ButtonCreate.PerformClick()
+                                    End Sub, Sub(f)
+                                                 Dim results = TryCast(f, frmResults)
+                                                 If results Is Nothing Then Return
+                                                 coverage.Add(results.LabelTitle.Text)
+                                                 For Each item As ListViewItem In results.lvData.Items
+                                                     coverage.Add(String.Join("|", item.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text)))
+                                                 Next
+                                                 results.Close()
+                                             End Sub)
+        ' Two pumps to fires in houses: incident 1001 is covered, the fire in a flat and the road incident are not.
+        Assert.Equal({"1 of 3 (33.3%) incidents covered", "FIRE|Flat||1", "RTC|||1"}, coverage.Take(3))
+        Dim stored = TestHost.Query("SELECT entName, incidentType, propertyType, namedPeriod, numAppliances FROM tblDeploymentRules d " &
+                                    "JOIN tblDeploymentRuleElements e ON d.entPK = e.entPK").Single()
+        Assert.Equal("TwoPumpsToFires|FIRE|House|Always|2", String.Join("|", stored))
+    End Sub
+
+    <Fact>
+    Public Sub PrioritisationIsStoredWithItsIncidentTypes()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        TestHost.Messages.Clear()
+        Dim form As New FormPrioritisation()
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.TextBoxName.Text = "FiresFirst"
+                                        form.TextBoxLimit.Text = "10"
+                                        form.ComboBoxIncidentCodes.SelectedItem = "FIRE"
+                                        form.ButtonAddIncidentCode.PerformClick()
+                                        form.ButtonCreate.PerformClick()
+                                    End Sub)
+        Assert.Equal({"'FiresFirst' saved"}, TestHost.Messages)
+        Dim stored = TestHost.Query("SELECT entName, entParam1, appliesType, appliesTo FROM tblPrioritisationRules d " &
+                                    "JOIN tblPrioritisationRuleElements e ON d.entPK = e.entPK").Single()
+        Assert.Equal("FiresFirst|10|Incident type|FIRE", String.Join("|", stored))
+    End Sub
+End Class
