@@ -13,12 +13,14 @@ Public Class AttendanceTests
         Globals.ExecuteSql("INSERT INTO tblIncidentResponseTimes VALUES (2, 1, 10, 'Absolute')")
     End Sub
 
-    Public Shared Function Analyse(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional stations As Boolean = False) As ResultsReader
+    Public Shared Function Analyse(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional stations As Boolean = False,
+                                   Optional coalesced As Boolean = False) As ResultsReader
         Dim results As New ResultsReader
         Dim form As New frmAttendance(mm)
         TestHost.ShowAndDrive(form, Sub()
                                         form.rbIncidentType.Checked = True
                                         form.CheckBoxStation.Checked = stations
+                                        form.RadioButtonIncidentTargets.Checked = coalesced
                                         form.cbTable.SelectedItem = "Historic Data"
                                         form.cmdCalculate.PerformClick()
                                     End Sub, AddressOf results.OnDialog)
@@ -47,6 +49,34 @@ Public Class AttendanceTests
         Assert.Contains("S2|Fire|2|10|1|0", stationRows)
         Assert.Contains("S2|Road|1|10|1|1", stationRows)
         Assert.Equal("Analysis of attendance by Incident Category targets", results.Sheet("Title").Cell(1, 1).GetString())
+    End Sub
+
+    <Fact>
+    Public Sub CoalescedTargetsCountTheIncidentsMeetingAllTheirTargets()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        SetTargets()
+        Dim results = Analyse(mm, coalesced:=True)
+        ' Fire 1001 misses its second-appliance target (12 > 10), fire 1003 needs one pump and meets it.
+        Assert.Equal({"Brigade|Fire|2|1|50.0", "Brigade|Road|1|1|100.0", "Brigade|no target|0"},
+                     results.Rows.Select(Function(r) String.Join("|", r)))
+        Assert.Equal("Analysis of attendance by coalesced Incident Category targets", results.Sheet("Title").Cell(1, 1).GetString())
+    End Sub
+
+    <Fact>
+    Public Sub AWorkbookThatIsNotAnAnalysisCannotBeCompared()
+        Dim mm = TestHost.Start(False)
+        Dim path = TestHost.NewFile(".xlsx")
+        Dim book As New ClosedXML.Excel.XLWorkbook()
+        book.Worksheets.Add("Data").Cell(1, 1).Value = "Not an analysis"
+        book.SaveAs(TestHost.LocalPath(path))
+        Dim form As New FormCompareWorkbooks(mm)
+        Dim caption As String = Nothing
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.ButtonBrowseBaseCase.PerformClick()
+                                        caption = form.LabelBaseCase.Text
+                                    End Sub, TestHost.FileDialogAnswer(path))
+        Assert.Equal("( Workbook compare not supported )", caption)
     End Sub
 
     <Fact>

@@ -1,9 +1,9 @@
 Imports Talbenor.WorkloadModeller
 
 Public Class IncidentsTests
-    Private Shared Function Analyse(stationGrounds As Boolean) As ResultsReader
+    Private Shared Function Analyse(stationGrounds As Boolean, Optional import As Boolean = True) As ResultsReader
         Dim mm = TestHost.Start()
-        ImportTests.ImportTestData(mm)
+        If import Then ImportTests.ImportTestData(mm)
         Dim results As New ResultsReader
         Dim form As New frmIncidentsAndStations(mm)
         TestHost.ShowAndDrive(form, Sub()
@@ -30,5 +30,12 @@ Public Class IncidentsTests
         Dim results = Analyse(False)
         Assert.Equal({"S1|North|2", "S2|South|3"}, results.Rows.Select(Function(r) String.Join("|", r)))
         Assert.Equal(3.0, results.Sheet("Results").Cell(3, 3).GetDouble())
+    End Sub
+
+    <Fact>
+    Public Sub ADatabaseWithNoCalloutsGivesAnEmptyResult()
+        Dim results = Analyse(False, False)
+        Assert.Empty(results.Rows)
+        Assert.Equal("Station Id", results.Sheet("Results").Cell(1, 1).GetString())
     End Sub
 End Class

@@ -112,6 +112,12 @@ Namespace Global.System.Data.OleDb
                 Catch ex As Exception
                 End Try
                 Dim aggregate = If(i < items.Count, Regex.Match(items(i), "^(MIN|MAX)\s*\(\s*(?:\[?\w+\]?\.)?\[?(\w+)\]?\s*\)", RegexOptions.IgnoreCase), Nothing)
+                ' A column of a derived table that is the Min or Max of a date, e.g. "TEMP.minOfAssigned".
+                Dim fromDerived = If(i < items.Count AndAlso declared = "", Regex.Match(sql,
+                    "\b(MIN|MAX)\s*\(\s*(?:\[?\w+\]?\.)?\[?(\w+)\]?\s*\)\s+AS\s+\[?" &
+                    Regex.Escape(Regex.Match(items(i), "(\w+)\]?(?:\s+AS\s+\[?\w+\]?)?$", RegexOptions.IgnoreCase).Groups(1).Value) & "\b",
+                    RegexOptions.IgnoreCase), Nothing)
+                If fromDerived IsNot Nothing AndAlso fromDerived.Success AndAlso Not (aggregate IsNot Nothing AndAlso aggregate.Success) Then aggregate = fromDerived
                 If aggregate IsNot Nothing AndAlso aggregate.Success Then
                     _types.Add(If(IsDateColumn(connection, aggregate.Groups(2).Value), OleDbType.Date, CType(Nothing, OleDbType?)))
                 ElseIf declared <> "" AndAlso Not Regex.IsMatch(items.ElementAtOrDefault(i) & "", "^(COUNT|SUM|AVG|STDEV)\s*\(", RegexOptions.IgnoreCase) Then
