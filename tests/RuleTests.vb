@@ -55,3 +55,4 @@ Public Class RuleTests
         Assert.Equal("FiresFirst|10|Incident type|FIRE", String.Join("|", stored))
     End Sub
 End Class
+

@@ -50,6 +50,26 @@ Public Class SetUpTests
         Assert.Equal({"S1", "S2"}, TestHost.Query("SELECT BaseId FROM tblSST_Copied ORDER BY BaseId").Select(Function(r) CStr(r(0))))
         Assert.Equal({"tblSST_Copied"}, TestHost.Query("SELECT TableName FROM tblStationSetTables").Select(Function(r) CStr(r(0))))
     End Sub
+    <Fact>
+    Public Sub ResourceSetAndShiftAreCopiedAndTheOriginalsDeleted()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        TurnoutTests.MakeSets(mm)
+        For Each kind In {ModellingSet.Appliances, ModellingSet.Shifts}
+            Dim original = If(kind = ModellingSet.Appliances, "Pumps", "Always")
+            Dim manager As New frmManageModellingSet(mm, kind)
+            TestHost.ShowAndDrive(manager, Sub()
+                                               SelectSet(manager, original)
+                                               manager.cmdExtra.PerformClick()
+                                               SelectSet(manager, original)
+                                               manager.cmdDeleteTable.PerformClick()
+                                           End Sub, CopyAs(original & "Copy"))
+        Next
+        Assert.Equal({"tblRST_PumpsCopy"}, Tables("tblRST_"))
+        Assert.Equal({"S1", "S2"}, TestHost.Query("SELECT BaseId FROM tblRST_PumpsCopy ORDER BY BaseId").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"# Dual Staffing #", "AlwaysCopy"}, TestHost.Query("SELECT ShiftName FROM tblShiftSystems ORDER BY ShiftName").Select(Function(r) CStr(r(0))))
+        Assert.Equal(7, TestHost.Query("SELECT * FROM tblShiftSystemElements e JOIN tblShiftSystems s ON e.ShiftId = s.ShiftId WHERE ShiftName = 'AlwaysCopy'").Count)
+    End Sub
 End Class
 
 Public Class ShiftTests
