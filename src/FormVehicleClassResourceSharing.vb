@@ -238,8 +238,9 @@ Public Class FormVehicleClassResourceSharing
     End Sub
 
     Private Sub DataGridViewResourceSharing_RowsRemoved(sender As Object, e As System.Windows.Forms.DataGridViewRowsRemovedEventArgs) Handles DataGridViewResourceSharing.RowsRemoved
-        ' Deleting a row frees its classes, so they must be offered in the combos again.
-        keepCombosUpdated()
+        ' Deleting a row frees its classes, so they must be offered in the combos again. Mono's grid
+        ' also removes its new row while InitializeComponent adds the columns, before Load has run.
+        If _vehicleClasses IsNot Nothing Then keepCombosUpdated()
     End Sub
 
 End Class

@@ -56,3 +56,28 @@ Public Class RuleTests
     End Sub
 End Class
 
+
+Public Class SharingTests
+    <Fact>
+    Public Sub ResourceSharingBetweenVehicleClassesIsStoredOnceAndShownAgain()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        TestHost.Messages.Clear()
+        Dim form As New FormVehicleClassResourceSharing()
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.DataGridViewResourceSharing.Rows.Add("Rescue", "Pump")
+                                        form.DataGridViewResourceSharing.Rows.Add("Rescue", "Pump")
+                                        form.ButtonSave.PerformClick()
+                                    End Sub)
+        Assert.StartsWith("Duplicate row detected", TestHost.Messages.First())
+        Assert.Equal("1 rows saved", TestHost.Messages.Last())
+        Dim again As New FormVehicleClassResourceSharing()
+        Dim shown As New List(Of String)
+        TestHost.ShowAndDrive(again, Sub()
+                                         For Each row As System.Windows.Forms.DataGridViewRow In again.DataGridViewResourceSharing.Rows
+                                             If row.Cells(0).Value IsNot Nothing Then shown.Add(row.Cells(0).Value & ">" & row.Cells(1).Value)
+                                         Next
+                                     End Sub)
+        Assert.Equal({"Rescue>Pump"}, shown)
+    End Sub
+End Class
