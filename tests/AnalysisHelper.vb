@@ -4,7 +4,8 @@ Imports Talbenor.WorkloadModeller
 ''' <summary>Drives frmResults when an analysis opens it: reads its list, exports it to a workbook, closes it.</summary>
 Public Class ResultsReader
     Public ReadOnly Rows As New List(Of String())
-    Public ReadOnly Workbook As String = TestHost.NewFile(".xlsx")
+    ''' <summary>The code's default extension: the workbook is written as xlsx content all the same.</summary>
+    Public ReadOnly Workbook As String = TestHost.NewFile(".xls")
     Private ReadOnly _handled As New HashSet(Of Form)
 
     Public Sub OnDialog(f As Form)
@@ -21,6 +22,8 @@ Public Class ResultsReader
     End Sub
 
     Public Function Sheet(name As String) As ClosedXML.Excel.IXLWorksheet
-        Return New ClosedXML.Excel.XLWorkbook(TestHost.LocalPath(Workbook)).Worksheet(name)
+        Using stream = IO.File.OpenRead(TestHost.LocalPath(Workbook))
+            Return New ClosedXML.Excel.XLWorkbook(stream).Worksheet(name)
+        End Using
     End Function
 End Class
