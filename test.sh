@@ -20,4 +20,7 @@ trap 'kill $xvfb_pid 2>/dev/null || true' EXIT
 sleep 1
 export DISPLAY=:$display
 cd bin
-mono xunit.console.exe TalbenorWorkloadModeller.Tests.dll -parallel none -noappdomain "$@"
+# Mono can fail while finalising GDI+ objects after the run has ended, so the runner's own
+# summary decides the result.
+mono xunit.console.exe TalbenorWorkloadModeller.Tests.dll -parallel none -noappdomain "$@" 2>&1 | tee ../bin/test-output.txt || true
+grep -Eq "Total: [0-9]+, Errors: 0, Failed: 0" ../bin/test-output.txt

@@ -11,6 +11,8 @@ Imports Talbenor.SIS.GisLink.Library
 ''' </summary>
 Public Module TestHost
     Private _installed As Boolean
+    ''' <summary>The plug-in as the host made it, made once: its audit file is named to the second.</summary>
+    Private _plugin As Object
     Public ReadOnly Property Messages As New List(Of String)
     Public Property Document As MapDocument
     Public ReadOnly Property WorkFolder As String = Path.Combine(Path.GetTempPath(), "wm-tests")
@@ -20,7 +22,7 @@ Public Module TestHost
         Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-GB")
         If Not _installed Then
             GisHost.Install(Path.Combine(Application.StartupPath, "TalbenorWorkloadModeller.dll"))
-            Answering(Sub() Activator.CreateInstance(GetType(Talbenor.WorkloadModeller.ClassWorkloadModeller), New SisApplication(New MapDocument(""))))
+            Answering(Sub() _plugin = Activator.CreateInstance(GetType(Talbenor.WorkloadModeller.ClassWorkloadModeller), New SisApplication(New MapDocument(""))))
             _installed = True
         End If
         Directory.CreateDirectory(WorkFolder)
@@ -94,11 +96,9 @@ Public Module TestHost
 
     ''' <summary>Runs a ribbon handler of the plug-in with a new MapModeller, as a click would.</summary>
     Public Sub Click(handler As String, Optional onDialog As Action(Of Form) = Nothing)
-        Dim plugin As Object = Nothing
-        Answering(Sub() plugin = Activator.CreateInstance(GetType(Talbenor.WorkloadModeller.ClassWorkloadModeller), New SisApplication(Document)))
         Messages.Clear()
-        Dim method = plugin.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance)
-        Answering(Sub() method.Invoke(plugin, {Nothing, New SisClickArgs(New MapModeller(Document))}), DialogResult.OK, onDialog)
+        Dim method = _plugin.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance)
+        Answering(Sub() method.Invoke(_plugin, {Nothing, New SisClickArgs(New MapModeller(Document))}), DialogResult.OK, onDialog)
     End Sub
 
     ''' <summary>Shows a form modally as the ribbon handlers do, runs the steps inside it, then closes it.</summary>
@@ -117,6 +117,7 @@ Public Module TestHost
         Answering(Sub() form.ShowDialog(), answer, Sub(f)
                                                        If f IsNot form AndAlso onDialog IsNot Nothing Then onDialog(f)
                                                    End Sub)
+        form.Dispose()
         If failure IsNot Nothing Then Throw New Exception("In " & form.Name & ": " & failure.Message, failure)
     End Sub
 
