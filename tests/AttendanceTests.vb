@@ -64,6 +64,27 @@ Public Class AttendanceTests
     End Sub
 
     <Fact>
+    Public Sub LifeRiskTargetsAreAbsoluteOrRelativeToTheFirstAppliance()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        Globals.ExecuteSql("INSERT INTO tblLifeRiskCategories (Category, SortOrder) VALUES ('High', 1)")
+        Globals.ExecuteSql("UPDATE tblIncidents SET LifeRiskCategory = 'High' WHERE IncidentNo IN (201001, 201003)")
+        Globals.ExecuteSql("INSERT INTO tblLifeRiskResponseTimes VALUES ('High', 1, 7, 'Absolute')")
+        Globals.ExecuteSql("INSERT INTO tblLifeRiskResponseTimes VALUES ('High', 2, 2, 'Relative')")
+        Globals.SetBackwardCompatibilityFlags()
+        Dim results As New ResultsReader
+        Dim form As New frmAttendance(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.rbLifeRisk.Checked = True
+                                        form.cbTable.SelectedItem = "Historic Data"
+                                        form.cmdCalculate.PerformClick()
+                                    End Sub, AddressOf results.OnDialog)
+        ' First pumps in 6 minutes meet 7; at 1001 the second came 6 minutes after the first, not within 2.
+        Assert.Equal({"Brigade|High|1|7|2|2|100.0|06:00", "Brigade|High|2|R2|1|0|0.0|06:00", "Brigade|Not a life risk|||2"},
+                     results.Rows.Select(Function(r) String.Join("|", r.Take(8))))
+    End Sub
+
+    <Fact>
     Public Sub AWorkbookThatIsNotAnAnalysisCannotBeCompared()
         Dim mm = TestHost.Start(False)
         Dim path = TestHost.NewFile(".xlsx")
