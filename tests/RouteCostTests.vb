@@ -53,6 +53,17 @@ Public Class RouteCostTests
                 End While
             End Using
         End Using
+        ' Reopened, the database shows its expression again.
+        Dim again As New frmStoredCostsCreateDb(mm)
+        Dim shown As New List(Of String)
+        TestHost.ShowAndDrive(again, Sub()
+                                         again.ButtonOpenExisting.PerformClick()
+                                         again.TabControl1.SelectedTab = again.TabPageRoutingFormula
+                                         For Each item As ListViewItem In again.ListViewFormula.Items
+                                             shown.Add(String.Join("|", item.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(i) i.Text)))
+                                         Next
+                                     End Sub, TestHost.FileDialogAnswer(costs))
+        Assert.Contains("Distance|_length#", shown)
         ' One cost per station and incident for the one expression: the straight-line length.
         Assert.Equal({"S1|201001|1|0", "S1|201002|1|5656.9", "S1|201003|1|223.6", "S1|201005|1|5590.2",
                       "S2|201001|1|5656.9", "S2|201002|1|0", "S2|201003|1|5590.2", "S2|201005|1|223.6"}, rows)

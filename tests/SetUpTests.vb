@@ -70,6 +70,21 @@ Public Class SetUpTests
         Assert.Equal({"# Dual Staffing #", "AlwaysCopy"}, TestHost.Query("SELECT ShiftName FROM tblShiftSystems ORDER BY ShiftName").Select(Function(r) CStr(r(0))))
         Assert.Equal(7, TestHost.Query("SELECT * FROM tblShiftSystemElements e JOIN tblShiftSystems s ON e.ShiftId = s.ShiftId WHERE ShiftName = 'AlwaysCopy'").Count)
     End Sub
+    <Fact>
+    Public Sub SetNamesThatAreEmptyOrTakenAreRefused()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        TestHost.Messages.Clear()
+        For Each name In {"", "Both", "Both"}
+            Dim sets As New frmBasesSets(mm, "", "")
+            TestHost.ShowAndDrive(sets, Sub()
+                                            sets.txtTableName.Text = name
+                                            sets.cmdSelectAll.PerformClick()
+                                            sets.cmdCreateBasesSet.PerformClick()
+                                        End Sub)
+        Next
+        Assert.Equal({"No table name specified", "Stations Set created (2 stations)", "Table already exists"}, TestHost.Messages)
+    End Sub
 End Class
 
 Public Class ShiftTests
