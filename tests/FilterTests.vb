@@ -3,7 +3,7 @@ Imports Talbenor.WorkloadModeller
 
 Public Class FilterTests
     ''' <summary>Checks the listed entries of a frmFilter dialog and saves them.</summary>
-    Private Shared Function Choose(ParamArray entries() As String) As Action(Of Form)
+    Public Shared Function Choose(ParamArray entries() As String) As Action(Of Form)
         Return Sub(f)
                    Dim filter = TryCast(f, frmFilter)
                    If filter Is Nothing Then Return

@@ -85,6 +85,30 @@ Public Class SetUpTests
         Next
         Assert.Equal({"No table name specified", "Stations Set created (2 stations)", "Table already exists"}, TestHost.Messages)
     End Sub
+    <Fact>
+    Public Sub ApplianceRequestSetTakesTheFilteredCalloutsOfOneStationAndDay()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        Dim filters As New frmSetFilters(mm)
+        TestHost.ShowAndDrive(filters, Sub()
+                                           filters.chkStation.Checked = True
+                                           filters.cmdSetFilterStation.PerformClick()
+                                           filters.dtpOnAfter.Value = New Date(2020, 3, 3)
+                                           filters.chkDateOnAfter.Checked = True
+                                           filters.dtpBefore.Value = New Date(2020, 3, 4)
+                                           filters.chkDateBefore.Checked = True
+                                       End Sub, FilterTests.Choose("S2"))
+        Dim requests As New frmApplianceRequestSets(mm)
+        TestHost.ShowAndDrive(requests, Sub()
+                                            requests.txtTableName.Text = "South"
+                                            requests.RadioButtonHistoric.Checked = True
+                                            requests.cmdCreateARsSet.PerformClick()
+                                        End Sub)
+        ' Incident 1002 is the only one S2 owns on 3 March: its pump and rescue callouts.
+        Assert.Equal({"201002|S2P1", "201002|S2R1"},
+                     TestHost.Query("SELECT IncidentNo, HistoricVehicleId FROM tblART_South ORDER BY HistoricVehicleId").Select(Function(r) r(0) & "|" & r(1)))
+        Assert.Equal(1, TestHost.Query("SELECT * FROM tblApplianceRequestTables WHERE TableName = 'tblART_South'").Count)
+    End Sub
 End Class
 
 Public Class ShiftTests
