@@ -20,18 +20,17 @@ Public Class RouteCostTests
         Next
     End Sub
 
-    <Fact>
-    Public Sub RouteCostsAreStoredForEachStationAndIncident()
-        Dim mm = TestHost.Start()
-        ImportTests.ImportTestData(mm)
+    ''' <summary>A new route-cost database with one expression, "Distance", used by every class, calculated.</summary>
+    Public Shared Function MakeCostDatabase(mm As MapModeller) As String
         AddNetwork(TestHost.Document)
-        TestHost.Messages.Clear()
         Dim costs = IO.Path.Combine(TestHost.WorkFolder, Guid.NewGuid().ToString("N") & ".sqlite")
         Dim form As New frmStoredCostsCreateDb(mm)
         TestHost.ShowAndDrive(form, Sub()
                                         form.ButtonCreateDatabase.PerformClick()
                                         form.TabControl1.SelectedTab = form.TabPageRoutingFormula
                                         form.ButtonAddFormula.PerformClick()
+                                        form.TabControl1.SelectedTab = form.TabPageVehicleMapping
+                                        form.ButtonAddVcMapping.PerformClick()
                                         form.TabControl1.SelectedTab = form.TabPageCalculate
                                         form.ButtonCalculate.PerformClick()
                                     End Sub, Sub(f)
@@ -39,17 +38,32 @@ Public Class RouteCostTests
                                                  Dim formula = TryCast(f, frmStoredCostsFormula)
                                                  If formula IsNot Nothing Then
                                                      formula.TextBoxFormulaName.Text = "Distance"
-                                                     formula.TextBoxFormula.Text = "_length#"
+                                                     formula.TextBoxFormula.Text = "_length# / 1000"
                                                      formula.ButtonOk.PerformClick()
                                                  End If
+                                                 Dim mapping = TryCast(f, frmStoredCostsVehicleClass)
+                                                 If mapping IsNot Nothing Then
+                                                     mapping.ComboBoxVehicleClass.SelectedItem = "*"
+                                                     mapping.ComboBoxFormula.SelectedItem = "Distance"
+                                                     mapping.ButtonOk.PerformClick()
+                                                 End If
                                              End Sub)
+        Return costs
+    End Function
+
+    <Fact>
+    Public Sub RouteCostsAreStoredForEachStationAndIncident()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        TestHost.Messages.Clear()
+        Dim costs = MakeCostDatabase(mm)
         Assert.Equal("Route Cost calculation is complete", TestHost.Messages.Last())
         Dim rows As New List(Of String)
         Using cn As New SQLite.SQLiteConnection("Data Source=" & costs), cmd As New SQLite.SQLiteCommand("SELECT * FROM tblRouteCosts ORDER BY 1, 2", cn)
             cn.Open()
             Using r = cmd.ExecuteReader()
                 While r.Read()
-                    rows.Add($"{r(0)}|{r(1)}|{r(2)}|{Math.Round(CDbl(r(3)), 1)}")
+                    rows.Add($"{r(0)}|{r(1)}|{r(2)}|{Math.Round(CDbl(r(3)), 2)}")
                 End While
             End Using
         End Using
@@ -63,10 +77,10 @@ Public Class RouteCostTests
                                              shown.Add(String.Join("|", item.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(i) i.Text)))
                                          Next
                                      End Sub, TestHost.FileDialogAnswer(costs))
-        Assert.Contains("Distance|_length#", shown)
-        ' One cost per station and incident for the one expression: the straight-line length.
-        Assert.Equal({"S1|201001|1|0", "S1|201002|1|5656.9", "S1|201003|1|223.6", "S1|201005|1|5590.2",
-                      "S2|201001|1|5656.9", "S2|201002|1|0", "S2|201003|1|5590.2", "S2|201005|1|223.6"}, rows)
+        Assert.Contains("Distance|_length# / 1000", shown)
+        ' One cost per station and incident for the one expression: the straight-line length in kilometres.
+        Assert.Equal({"S1|201001|1|0", "S1|201002|1|5.66", "S1|201003|1|0.22", "S1|201005|1|5.59",
+                      "S2|201001|1|5.66", "S2|201002|1|0", "S2|201003|1|5.59", "S2|201005|1|0.22"}, rows)
     End Sub
 
     <Fact>
@@ -78,5 +92,35 @@ Public Class RouteCostTests
                                         form.ButtonOk.PerformClick()
                                     End Sub)
         Assert.Equal({"Both the expression and its name must be entered"}, TestHost.Messages)
+    End Sub
+End Class
+
+Public Class PreCalculatedTurnoutTests
+    <Fact>
+    Public Sub TheTurnoutModelUsesTheStoredCostsOfEachVehicleClass()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        Dim costs = RouteCostTests.MakeCostDatabase(mm)
+        TurnoutTests.MakeSets(mm)
+        TestHost.Messages.Clear()
+        Dim form As New frmModelling(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.cbARTables.SelectedItem = "March"
+                                        form.cbRSTables.SelectedItem = "Pumps"
+                                        form.cbStationTables.SelectedItem = "Both"
+                                        form.txtRSName.Text = "Stored"
+                                        form.cmdOptions.PerformClick()
+                                        form.cmdModelTurnout.PerformClick()
+                                    End Sub, Sub(f)
+                                                 Dim options = TryCast(f, frmPredictionOptions)
+                                                 If options Is Nothing Then Return
+                                                 options.rbPreCalcNetwork.Checked = True
+                                                 options.txtPrecalcDatabase.Text = costs
+                                                 options.cmdClose.PerformClick()
+                                             End Sub)
+        Assert.Equal("Model complete. Output is 'Stored'", TestHost.Messages.Last())
+        ' The far pump's journey to incident 1001 takes the stored cost of its class's expression: 5.66 minutes.
+        Dim far = TestHost.Query("SELECT Mobilised, InAttendance FROM tblMO_Stored WHERE IncidentNo = 201001 AND VehicleId = '2'").Single()
+        Assert.Equal(Math.Sqrt(2 * 4000 ^ 2) / 1000, (CDbl(far(1)) - CDbl(far(0))) * 1440, 3)
     End Sub
 End Class

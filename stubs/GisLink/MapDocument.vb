@@ -183,6 +183,8 @@ Namespace Talbenor.SIS.GisLink.Library
         Public ReadOnly Property Loci As New Dictionary(Of String, MapLocus)(StringComparer.OrdinalIgnoreCase)
         Public ReadOnly Property Selection As New List(Of MapItem)
         Public ReadOnly Property Schemas As New Dictionary(Of String, List(Of SchemaColumn))(StringComparer.OrdinalIgnoreCase)
+        ''' <summary>The formulas list attributes were last given (SetListFormula), by attribute name.</summary>
+        Public ReadOnly Property AttributeFormulas As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         ''' <summary>Everything drawn (themes, styles, redraws, commands), in order.</summary>
         Public ReadOnly Property Drawing As New List(Of String)
         Friend ReadOnly Filters As New Dictionary(Of String, MapFilter)(StringComparer.OrdinalIgnoreCase)

@@ -396,6 +396,8 @@ Namespace Talbenor.SIS.GisLink.Library
         End Sub
 
         Public Sub SetListFormula(list As String, name As String, formula As String)
+            Document.AttributeFormulas.Remove(name)
+            Document.AttributeFormulas(name) = formula
             Dim e As New Expression(formula)
             For Each it In Me.List(list) : it.SetValue(name, e.Evaluate(Document, it)) : Next
         End Sub
@@ -560,8 +562,8 @@ Namespace Talbenor.SIS.GisLink.Library
         End Sub
 
         ''' <summary>
-        ''' Costs from list item origin to the other items, "(index,cost)" each: the straight-line length,
-        ''' as no road network stands behind this stand-in. maxCost limits it.
+        ''' Costs from list item origin to the other items, "(index,cost)" each: the cost attribute of one
+        ''' straight link between them, as no road network stands behind this stand-in. maxCost limits it.
         ''' </summary>
         Public Function MultiRoute(list As String, origin As Integer, count As Integer, maxCost As Double,
                                    snapDistance As Double, costAttribute As String, filter As String, noGo As String) As String
@@ -572,7 +574,13 @@ Namespace Talbenor.SIS.GisLink.Library
             For i = 0 To l.Count - 1
                 If i = origin Then Continue For
                 Dim distance = Math.Sqrt((l(i).X - from.X) ^ 2 + (l(i).Y - from.Y) ^ 2)
-                Dim cost = distance
+                ' The route is one straight link: the attribute formulas the links were given apply to it.
+                Dim route As New MapItem With {.ItemClass = "Link"}
+                route.Properties("_length") = distance
+                For Each f In Document.AttributeFormulas
+                    route.Properties(MapItem.BareName(f.Key)) = Document.Evaluate(f.Value, route)
+                Next
+                Dim cost = CDbl(If(route.GetValue(costAttribute), distance))
                 If cost > maxCost Then Continue For
                 result.Append($"({i},{Inv(cost)}")
                 If advanced Then result.Append($",{Inv(distance)}")
