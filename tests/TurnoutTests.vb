@@ -57,11 +57,11 @@ Public Class TurnoutTests
     End Sub
 
     ''' <summary>Runs the turnout model of the March callouts against the Pumps and Both sets.</summary>
-    Public Shared Sub RunModel(mm As Talbenor.SIS.GisLink.Library.MapModeller, name As String)
+    Public Shared Sub RunModel(mm As Talbenor.SIS.GisLink.Library.MapModeller, name As String, Optional resources As String = "Pumps")
         Dim form As New frmModelling(mm)
         TestHost.ShowAndDrive(form, Sub()
                                         form.cbARTables.SelectedItem = "March"
-                                        form.cbRSTables.SelectedItem = "Pumps"
+                                        form.cbRSTables.SelectedItem = resources
                                         form.cbStationTables.SelectedItem = "Both"
                                         form.txtRSName.Text = name
                                         form.cmdOptions.PerformClick()
@@ -85,6 +85,38 @@ Public Class TurnoutTests
         Assert.Equal(CDbl(incident1(0)(0)), CDbl(incident1(0)(1)), 9)
         Assert.True(CDbl(incident1(1)(1)) > CDbl(incident1(1)(0)))
         Assert.Equal(1, TestHost.Query("SELECT * FROM tblTurnoutModels WHERE tblMO_table = 'tblMO_Run1'").Count)
+    End Sub
+
+    <Fact>
+    Public Sub AnApplianceOffShiftIsPassedOver()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        MakeSets(mm)
+        ' S2's pump works Tuesday evenings only.
+        Dim shift As New FormShift("", "")
+        TestHost.ShowAndDrive(shift, Sub()
+                                         shift.TextBoxShiftName.Text = "Evenings"
+                                         shift.DataGridViewShiftElements.Rows.Add("Tuesday", "18:00:00", "23:59:59", 100, 1)
+                                         shift.ButtonCreate.PerformClick()
+                                     End Sub)
+        Dim resources As New frmResourceSets(mm, "", "")
+        TestHost.ShowAndDrive(resources, Sub()
+                                             resources.txtTableName.Text = "EveningS2"
+                                             For Each station In {"S1", "S2"}
+                                                 Dim row = resources.dg.Rows(resources.dg.Rows.Add())
+                                                 row.Cells("Vehicle").Value = "Pump"
+                                                 row.Cells("Shift").Value = If(station = "S1", "Always", "Evenings")
+                                                 row.Cells("Station").Value = station
+                                                 row.Cells("Number").Value = 1
+                                             Next
+                                             resources.cmdCreateRSSet.PerformClick()
+                                         End Sub)
+        RunModel(mm, "Evening", "EveningS2")
+        ' Incident 1002 at S2 on Tuesday afternoon asks for two: only S1's pump (resource 1) is on
+        ' shift, so it answers both requests, the second once it is free again.
+        Dim calls = TestHost.Query("SELECT VehicleId, Mobilised, Released FROM tblMO_Evening WHERE IncidentNo = 201002 ORDER BY Mobilised")
+        Assert.Equal({"1", "1"}, calls.Select(Function(r) CStr(r(0))))
+        Assert.True(CDbl(calls(1)(1)) >= CDbl(calls(0)(2)))
     End Sub
 
     <Fact>
