@@ -10,16 +10,18 @@ Public Class ImportTests
     ''' that fill missing times: mobilised a minute after assignment, in attendance five minutes
     ''' later, released at the incident's stop.
     ''' </summary>
-    Public Shared Sub ImportTestData(mm As Talbenor.SIS.GisLink.Library.MapModeller)
+    Public Shared Sub ImportTestData(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional prefix As String = "")
         For Each kv In {"SetMobilised$=Yes", "MobilisedGap$=1.0", "SetInattendance$=Yes", "InAttendanceGap$=5", "SetReleasedFromIncidentStop$=Yes"}
             TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::" & kv.Split("="c)(0), kv.Split("="c)(1))
         Next
-        Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S1', 'North', 1000, 1000, 0)")
-        Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S2', 'South', 5000, 5000, 0)")
+        If Globals.CountRecords("tblBases") = 0 Then
+            Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S1', 'North', 1000, 1000, 0)")
+            Globals.ExecuteSql("INSERT INTO tblBases (BaseId, BaseName, Easting, Northing, OverBorder) VALUES ('S2', 'South', 5000, 5000, 0)")
+        End If
         Dim form As New frmLoadIncidentData(mm)
         TestHost.ShowAndDrive(form, Sub()
-                                        form.txtIncidentFile.Text = Path.Combine(DataFolder, "incidents.csv")
-                                        form.txtCalloutFile.Text = Path.Combine(DataFolder, "callouts.csv")
+                                        form.txtIncidentFile.Text = Path.Combine(DataFolder, prefix & "incidents.csv")
+                                        form.txtCalloutFile.Text = Path.Combine(DataFolder, prefix & "callouts.csv")
                                         form.cmdImport.PerformClick()
                                     End Sub)
     End Sub

@@ -2,9 +2,11 @@ Imports System.Windows.Forms
 Imports Talbenor.WorkloadModeller
 
 Public Class UtilisationTests
-    Private Shared Function Analyse(choose As Action(Of frmUnitUtilisation), Optional ByRef output As String = Nothing) As ClosedXML.Excel.XLWorkbook
+    Private Shared Function Analyse(choose As Action(Of frmUnitUtilisation), Optional ByRef output As String = Nothing,
+                                    Optional data As String = "") As ClosedXML.Excel.XLWorkbook
         Dim mm = TestHost.Start()
         ImportTests.ImportTestData(mm)
+        If data <> "" Then ImportTests.ImportTestData(mm, data)
         TestHost.Messages.Clear()
         output = TestHost.NewFile(".xlsx")
         Dim answer = output
@@ -44,6 +46,18 @@ Public Class UtilisationTests
         Dim workbook As New wmWorkbook
         workbook.openWorkbook(output)
         Assert.Equal(wmWorkbookType.UtilisationByStation, workbook.workbookType)
+    End Sub
+
+    <Fact>
+    Public Sub BusyTimeRunsOverMidnightAndOverlapsAdd()
+        ' With the other callouts, two pumps of S1 at one more fire on Tuesday: 23:30 to 00:40, and
+        ' 23:45 to 00:10. The days counted run from the first incident's day up to, not including, the
+        ' last one's: Tuesday and Wednesday.
+        Dim book = Analyse(Sub(f) f.RadioButtonStationCharts.Checked = True, data:="late-")
+        Assert.Equal(2.0, book.Worksheet("Tuesday").Cell(25, 2).GetDouble())
+        Assert.Equal(2.0, book.Worksheet("Wednesday").Cell(2, 2).GetDouble())
+        Assert.Equal(0.0, book.Worksheet("Wednesday").Cell(3, 2).GetDouble())
+        Assert.Equal(0.0, book.Worksheet("Thursday").Cell(13, 3).GetDouble())
     End Sub
 
     <Fact>
