@@ -54,3 +54,20 @@ Public Class BatchTests
         Assert.Equal("Brigade|Fire|1|8|2|2", String.Join("|", Enumerable.Range(1, 6).Select(Function(c) results.Cell(2, c).GetFormattedString())))
     End Sub
 End Class
+
+Public Class BatchFileTests
+    <Fact>
+    Public Sub AFileThatIsNoBatchIsReported()
+        Dim mm = TestHost.Start()
+        Dim notBatch = TestHost.NewFile(".xml")
+        IO.File.WriteAllText(TestHost.LocalPath(notBatch), "<Something/>")
+        Dim rows As Integer = -1
+        Dim form As New FormBatch(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.OpenToolStripMenuItem.PerformClick()
+                                        rows = form.DataGridViewOperations.RowCount
+                                    End Sub, TestHost.FileDialogAnswer(notBatch))
+        Assert.Equal(0, rows)
+        Assert.Contains("error in XML document", TestHost.Messages.Single())
+    End Sub
+End Class
