@@ -84,6 +84,40 @@ Public Class RouteCostTests
     End Sub
 
     <Fact>
+    Public Sub ACalculationContinuesFromTheStationsNotYetDone()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        Dim costs = MakeCostDatabase(mm)
+        ' As if the run had stopped after station S1: S2's costs and progress are gone.
+        Using cn As New SQLite.SQLiteConnection("Data Source=" & costs), cmd As New SQLite.SQLiteCommand(
+            "DELETE FROM tblRouteCosts WHERE FromId = 'S2'; DELETE FROM tblCalcProgress WHERE FromId = 'S2'; UPDATE tblRouteCosts SET RouteCost = -1 WHERE FromId = 'S1'", cn)
+            cn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim form As New frmStoredCostsCreateDb(mm)
+        TestHost.ShowAndDrive(form, Sub()
+                                        form.ButtonOpenExisting.PerformClick()
+                                        form.TabControl1.SelectedTab = form.TabPageCalculate
+                                        form.RadioButtonContinue.Checked = True
+                                        form.ButtonCalculate.PerformClick()
+                                    End Sub, TestHost.FileDialogAnswer(costs))
+        Dim byStation As New Dictionary(Of String, List(Of Double))
+        Using cn As New SQLite.SQLiteConnection("Data Source=" & costs), cmd As New SQLite.SQLiteCommand("SELECT FromId, RouteCost FROM tblRouteCosts", cn)
+            cn.Open()
+            Using r = cmd.ExecuteReader()
+                While r.Read()
+                    If Not byStation.ContainsKey(CStr(r(0))) Then byStation(CStr(r(0))) = New List(Of Double)
+                    byStation(CStr(r(0))).Add(CDbl(r(1)))
+                End While
+            End Using
+        End Using
+        ' S1 was done and is left alone; S2 is calculated again.
+        Assert.Equal({-1.0, -1.0, -1.0, -1.0}, byStation("S1"))
+        Assert.Equal(4, byStation("S2").Count)
+        Assert.Contains(0.0, byStation("S2"))
+    End Sub
+
+    <Fact>
     Public Sub AnExpressionWithoutANameIsRefused()
         Dim mm = TestHost.Start()
         Dim form As New frmStoredCostsFormula(New frmStoredCostsCreateDb(mm))
