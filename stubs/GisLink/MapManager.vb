@@ -21,10 +21,9 @@ Namespace Talbenor.SIS.GisLink.Library
             Return d.ToString("R", CultureInfo.InvariantCulture)
         End Function
 
-        Private Function Record(text As String) As Boolean
+        Private Sub Record(text As String)
             Document.Drawing.Add(text)
-            Return True
-        End Function
+        End Sub
 
         ' ---- properties of the application, view, overlays, datasets, schemas and the current item ----
         Private Function GetProperty(comType As Integer, index As Integer, name As String) As Object
@@ -78,7 +77,7 @@ Namespace Talbenor.SIS.GisLink.Library
             Return Nothing
         End Function
 
-        Private Sub SetProperty(comType As Integer, index As Integer, name As String, value As Object)
+        Public Sub SetProperty(comType As Integer, index As Integer, name As String, value As Object)
             Dim d = Document
             Dim bare = MapItem.BareName(name).ToLowerInvariant()
             Select Case comType
@@ -135,10 +134,6 @@ Namespace Talbenor.SIS.GisLink.Library
         End Sub
 
         Public Sub SetFlt(comType As Integer, index As Integer, name As String, value As Double)
-            SetProperty(comType, index, name, value)
-        End Sub
-
-        Public Sub SetProperty(comType As Integer, index As Integer, name As String, value As Object, Optional unused As Integer = 0)
             SetProperty(comType, index, name, value)
         End Sub
 

@@ -37,7 +37,7 @@ Namespace Talbenor.SIS.GisLink.Library
         End Sub
 
         Public Sub sisSetProperty(sis As MapManager, comType As Integer, index As Integer, name As String, value As Object)
-            sis.SetProperty(comType, index, name, value, 0)
+            sis.SetProperty(comType, index, name, value)
         End Sub
 
         Public Function sisDefineRecordset(sis As MapManager, name As String, connection As String, tables As String, fields As String, names As String, where As String) As Boolean
