@@ -21,6 +21,10 @@ sleep 1
 export DISPLAY=:$display
 cd bin
 # Mono can fail while finalising GDI+ objects after the run has ended, so the runner's own
-# summary decides the result.
-mono xunit.console.exe TalbenorWorkloadModeller.Tests.dll -parallel none -noappdomain "$@" 2>&1 | tee ../bin/test-output.txt || true
+# summary decides the result. A run that Mono aborts before its summary (a rare native crash) is
+# made once more; a run that reports failures is not.
+for attempt in 1 2; do
+  mono xunit.console.exe TalbenorWorkloadModeller.Tests.dll -parallel none -noappdomain "$@" 2>&1 | tee ../bin/test-output.txt || true
+  grep -Eq "Total: [0-9]+, Errors" ../bin/test-output.txt && break
+done
 grep -Eq "Total: [0-9]+, Errors: 0, Failed: 0" ../bin/test-output.txt

@@ -6,7 +6,11 @@ Public Class ClassAdditVehIncParas
     Public ReadOnly items As New List(Of ClassVehIncPara)
 
     Public Sub New()
-        If gvAccessCn Is Nothing OrElse gvAccessCn.State = ConnectionState.Closed Then Return
+        If gvAccessCn Is Nothing Then gvAccessCn = New System.Data.OleDb.OleDbConnection
+        If gvAccessCn.State = ConnectionState.Closed Then
+            gvAccessCn.ConnectionString = AccessConString
+            gvAccessCn.Open()
+        End If
         Dim sql = "SELECT tblVehicleIncidentAssociation.VehicleClassPk, OriginalIncidentType, MustAccompany, Qualifier, Para1, NamedPeriod " &
                   "FROM tblVehicleIncidentAssociation INNER JOIN tblVehicleClasses ON tblVehicleIncidentAssociation.VehicleClassPk = tblVehicleClasses.VehicleClassPk " &
                   "ORDER BY tblVehicleClasses.SelectionOrder"

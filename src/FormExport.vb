@@ -201,14 +201,11 @@ Public Class FormExport
     End Sub
 
     Private Sub RadioButtonIncidentCategories_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles RadioButtonLifeRisk.CheckedChanged, RadioButtonIncidentCategories.CheckedChanged
-        ' The choice is only saved when the analysis calculation key is not "Standard". A missing
-        ' key reads as "Standard", so nothing is saved then.
-        If _sis.GetProfileStr("WorkloadModeller::Export::Attendance$", "LifeRisk") <> "Standard" Then
-            If RadioButtonIncidentCategories.Checked Then
-                _sis.SetProfileStr("WorkloadModeller::Export::Attendance$", "IncidentCategory")
-            Else
-                _sis.SetProfileStr("WorkloadModeller::Export::Attendance$", "LifeRisk")
-            End If
+        ' Saved under the key Load reads it back from.
+        If RadioButtonIncidentCategories.Checked Then
+            _sis.SetProfileStr("WorkloadModeller::Export::Attendance$", "IncidentCategory")
+        Else
+            _sis.SetProfileStr("WorkloadModeller::Export::Attendance$", "LifeRisk")
         End If
     End Sub
 
