@@ -14,11 +14,12 @@ Public Class AttendanceTests
     End Sub
 
     Public Shared Function Analyse(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional stations As Boolean = False,
-                                   Optional coalesced As Boolean = False) As ResultsReader
+                                   Optional coalesced As Boolean = False, Optional lifeRisk As Boolean = False) As ResultsReader
         Dim results As New ResultsReader
         Dim form As New frmAttendance(mm)
         TestHost.ShowAndDrive(form, Sub()
-                                        form.rbIncidentType.Checked = True
+                                        form.rbIncidentType.Checked = Not lifeRisk
+                                        form.rbLifeRisk.Checked = lifeRisk
                                         form.CheckBoxStation.Checked = stations
                                         form.RadioButtonIncidentTargets.Checked = coalesced
                                         form.cbTable.SelectedItem = "Historic Data"
@@ -72,13 +73,7 @@ Public Class AttendanceTests
         Globals.ExecuteSql("INSERT INTO tblLifeRiskResponseTimes VALUES ('High', 1, 7, 'Absolute')")
         Globals.ExecuteSql("INSERT INTO tblLifeRiskResponseTimes VALUES ('High', 2, 2, 'Relative')")
         Globals.SetBackwardCompatibilityFlags()
-        Dim results As New ResultsReader
-        Dim form As New frmAttendance(mm)
-        TestHost.ShowAndDrive(form, Sub()
-                                        form.rbLifeRisk.Checked = True
-                                        form.cbTable.SelectedItem = "Historic Data"
-                                        form.cmdCalculate.PerformClick()
-                                    End Sub, AddressOf results.OnDialog)
+        Dim results = Analyse(mm, lifeRisk:=True)
         ' First pumps in 6 minutes meet 7; at 1001 the second came 6 minutes after the first, not within 2.
         Assert.Equal({"Brigade|High|1|7|2|2|100.0|06:00", "Brigade|High|2|R2|1|0|0.0|06:00", "Brigade|Not a life risk|||2"},
                      results.Rows.Select(Function(r) String.Join("|", r.Take(8))))

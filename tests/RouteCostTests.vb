@@ -137,21 +137,13 @@ Public Class PreCalculatedTurnoutTests
         Dim costs = RouteCostTests.MakeCostDatabase(mm)
         TurnoutTests.MakeSets(mm)
         TestHost.Messages.Clear()
-        Dim form As New frmModelling(mm)
-        TestHost.ShowAndDrive(form, Sub()
-                                        form.cbARTables.SelectedItem = "March"
-                                        form.cbRSTables.SelectedItem = "Pumps"
-                                        form.cbStationTables.SelectedItem = "Both"
-                                        form.txtRSName.Text = "Stored"
-                                        form.cmdOptions.PerformClick()
-                                        form.cmdModelTurnout.PerformClick()
-                                    End Sub, Sub(f)
-                                                 Dim options = TryCast(f, frmPredictionOptions)
-                                                 If options Is Nothing Then Return
-                                                 options.rbPreCalcNetwork.Checked = True
-                                                 options.txtPrecalcDatabase.Text = costs
-                                                 options.cmdClose.PerformClick()
-                                             End Sub)
+        TurnoutTests.RunModel(mm, "Stored", options:=Sub(f)
+                                                          Dim options = TryCast(f, frmPredictionOptions)
+                                                          If options Is Nothing Then Return
+                                                          options.rbPreCalcNetwork.Checked = True
+                                                          options.txtPrecalcDatabase.Text = costs
+                                                          options.cmdClose.PerformClick()
+                                                      End Sub)
         Assert.Equal("Model complete. Output is 'Stored'", TestHost.Messages.Last())
         ' The far pump's journey to incident 1001 takes the stored cost of its class's expression: 5.66 minutes.
         Dim far = TestHost.Query("SELECT Mobilised, InAttendance FROM tblMO_Stored WHERE IncidentNo = 201001 AND VehicleId = '2'").Single()

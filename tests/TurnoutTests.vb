@@ -22,18 +22,7 @@ Public Class TurnoutTests
                                             stations.cmdSelectAll.PerformClick()
                                             stations.cmdCreateBasesSet.PerformClick()
                                         End Sub)
-        Dim resources As New frmResourceSets(mm, "", "")
-        TestHost.ShowAndDrive(resources, Sub()
-                                             resources.txtTableName.Text = "Pumps"
-                                             For Each station In {"S1", "S2"}
-                                                 Dim row = resources.dg.Rows(resources.dg.Rows.Add())
-                                                 row.Cells("Vehicle").Value = "Pump"
-                                                 row.Cells("Shift").Value = "Always"
-                                                 row.Cells("Station").Value = station
-                                                 row.Cells("Number").Value = 1
-                                             Next
-                                             resources.cmdCreateRSSet.PerformClick()
-                                         End Sub)
+        MakeResourceSet(mm, "Pumps", Function(station) "Always")
         ' Pumps go to every incident type: a general-purpose class.
         Dim mapping As New FormVehicleIncidentMapping(mm)
         TestHost.ShowAndDrive(mapping, Sub()
@@ -48,6 +37,22 @@ Public Class TurnoutTests
                                         End Sub)
     End Sub
 
+    ''' <summary>A resource set of one pump at each station, on the shift the function gives it.</summary>
+    Public Shared Sub MakeResourceSet(mm As Talbenor.SIS.GisLink.Library.MapModeller, name As String, shiftAt As Func(Of String, String))
+        Dim resources As New frmResourceSets(mm, "", "")
+        TestHost.ShowAndDrive(resources, Sub()
+                                             resources.txtTableName.Text = name
+                                             For Each station In {"S1", "S2"}
+                                                 Dim row = resources.dg.Rows(resources.dg.Rows.Add())
+                                                 row.Cells("Vehicle").Value = "Pump"
+                                                 row.Cells("Shift").Value = shiftAt(station)
+                                                 row.Cells("Station").Value = station
+                                                 row.Cells("Number").Value = 1
+                                             Next
+                                             resources.cmdCreateRSSet.PerformClick()
+                                         End Sub)
+    End Sub
+
     ''' <summary>Options...: incidents go to the nearest station in a straight line.</summary>
     Public Shared Sub NearestStation(f As Form)
         Dim options = TryCast(f, frmPredictionOptions)
@@ -57,7 +62,8 @@ Public Class TurnoutTests
     End Sub
 
     ''' <summary>Runs the turnout model of the March callouts against the Pumps and Both sets.</summary>
-    Public Shared Sub RunModel(mm As Talbenor.SIS.GisLink.Library.MapModeller, name As String, Optional resources As String = "Pumps")
+    Public Shared Sub RunModel(mm As Talbenor.SIS.GisLink.Library.MapModeller, name As String, Optional resources As String = "Pumps",
+                               Optional options As Action(Of Form) = Nothing)
         Dim form As New frmModelling(mm)
         TestHost.ShowAndDrive(form, Sub()
                                         form.cbARTables.SelectedItem = "March"
@@ -66,7 +72,7 @@ Public Class TurnoutTests
                                         form.txtRSName.Text = name
                                         form.cmdOptions.PerformClick()
                                         form.cmdModelTurnout.PerformClick()
-                                    End Sub, AddressOf NearestStation)
+                                    End Sub, If(options, AddressOf NearestStation))
     End Sub
 
     <Fact>
@@ -99,18 +105,7 @@ Public Class TurnoutTests
                                          shift.DataGridViewShiftElements.Rows.Add("Tuesday", "18:00:00", "23:59:59", 100, 1)
                                          shift.ButtonCreate.PerformClick()
                                      End Sub)
-        Dim resources As New frmResourceSets(mm, "", "")
-        TestHost.ShowAndDrive(resources, Sub()
-                                             resources.txtTableName.Text = "EveningS2"
-                                             For Each station In {"S1", "S2"}
-                                                 Dim row = resources.dg.Rows(resources.dg.Rows.Add())
-                                                 row.Cells("Vehicle").Value = "Pump"
-                                                 row.Cells("Shift").Value = If(station = "S1", "Always", "Evenings")
-                                                 row.Cells("Station").Value = station
-                                                 row.Cells("Number").Value = 1
-                                             Next
-                                             resources.cmdCreateRSSet.PerformClick()
-                                         End Sub)
+        MakeResourceSet(mm, "EveningS2", Function(station) If(station = "S1", "Always", "Evenings"))
         RunModel(mm, "Evening", "EveningS2")
         ' Incident 1002 at S2 on Tuesday afternoon asks for two: only S1's pump (resource 1) is on
         ' shift, so it answers both requests, the second once it is free again.
