@@ -103,7 +103,7 @@ Public Class frmLoadIncidentData
     End Function
 
     ''' <summary>The database number for a source incident number, by gvIncidentNumberScheme.</summary>
-    Friend Shared Function MakeIncidentNo(sourceNumber As String, incidentDate As Double) As Long
+    Private Shared Function MakeIncidentNo(sourceNumber As String, incidentDate As Double) As Long
         Select Case gvIncidentNumberScheme
             Case "NONE"
                 Return CLng(sourceNumber)
@@ -141,8 +141,8 @@ Public Class frmLoadIncidentData
         Return result
     End Function
 
-    Private Shared Function Exists(sql As String, value As Object) As Boolean
-        Return Scalar(sql, value) IsNot Nothing
+    Private Shared Function Exists(sql As String, ParamArray values() As Object) As Boolean
+        Return Scalar(sql, values) IsNot Nothing
     End Function
 
     Private Sub AddIncidentType(table As String, incidentType As String)
@@ -214,7 +214,7 @@ Public Class frmLoadIncidentData
     ''' Fills the times a callout lacks by the callout options: Mobilised from Assigned,
     ''' InAttendance from Mobilised, Released from the incident's stop, then from InAttendance.
     ''' </summary>
-    Friend Sub ApplyCalloutOptions(incidentNo As Long, assigned As Double, ByRef mobilised As Double?,
+    Private Sub ApplyCalloutOptions(incidentNo As Long, assigned As Double, ByRef mobilised As Double?,
                                    ByRef inAttendance As Double?, ByRef released As Double?)
         Dim gap = Function(key As String) Val(sisGetProfileStr(sis, $"WorkloadModeller::CalloutOption::{key}$", "0.0")) / 1440
         Dim chosen = Function(key As String) sisGetProfileStr(sis, $"WorkloadModeller::CalloutOption::{key}$", "No") = "Yes"
@@ -243,7 +243,9 @@ Public Class frmLoadIncidentData
                 Dim assigned = GetDateSerial(Field(record, 4))
                 Dim incidentNo As Long
                 If Not _incidentNumbers.TryGetValue(Field(record, 1), incidentNo) Then
-                    incidentNo = If(gvIncidentNumberScheme = "RETAIN", 0, MakeIncidentNo(Field(record, 1), assigned))
+                    incidentNo = If(gvIncidentNumberScheme = "RETAIN",
+                        CLng(If(Scalar("SELECT IncidentNo FROM tblOriginalIncidentNumbers WHERE OriginalIncidentNumber = ?", Field(record, 1)), 0)),
+                        MakeIncidentNo(Field(record, 1), assigned))
                     If incidentNo = 0 OrElse Not Exists("SELECT IncidentNo FROM tblIncidents WHERE IncidentNo = ?", incidentNo) Then
                         _problems.Add($"Callout {Field(record, 2)} to incident {Field(record, 1)}: the incident is not in the database")
                         Continue For
@@ -253,6 +255,11 @@ Public Class frmLoadIncidentData
                 Dim mobilised = readTime(5), inAttendance = readTime(6), released = readTime(7)
                 ApplyCalloutOptions(incidentNo, assigned, mobilised, inAttendance, released)
                 Dim vehicleId = Field(record, 2)
+                If Exists("SELECT IncidentNo FROM tblIncidentApplianceAssociation WHERE IncidentNo = ? AND VehicleId = ? AND Assigned = ?",
+                          incidentNo, vehicleId, assigned) Then
+                    _problems.Add($"Callout {vehicleId} to incident {Field(record, 1)}: already in the database")
+                    Continue For
+                End If
                 If Not Exists("SELECT VehicleId FROM tblAppliances WHERE VehicleId = ?", vehicleId) Then
                     Execute("INSERT INTO tblAppliances (VehicleId, VehicleClass) VALUES (?, ?)", vehicleId, VehicleClassPk(Field(record, 3)))
                 End If

@@ -10,7 +10,8 @@ Public Class ImportTests
     ''' that fill missing times: mobilised a minute after assignment, in attendance five minutes
     ''' later, released at the incident's stop.
     ''' </summary>
-    Public Shared Sub ImportTestData(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional prefix As String = "")
+    Public Shared Sub ImportTestData(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional prefix As String = "",
+                                     Optional incidents As Boolean = True, Optional callouts As Boolean = True)
         For Each kv In {"SetMobilised$=Yes", "MobilisedGap$=1.0", "SetInattendance$=Yes", "InAttendanceGap$=5", "SetReleasedFromIncidentStop$=Yes"}
             TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::" & kv.Split("="c)(0), kv.Split("="c)(1))
         Next
@@ -20,8 +21,8 @@ Public Class ImportTests
         End If
         Dim form As New frmLoadIncidentData(mm)
         TestHost.ShowAndDrive(form, Sub()
-                                        form.txtIncidentFile.Text = Path.Combine(DataFolder, prefix & "incidents.csv")
-                                        form.txtCalloutFile.Text = Path.Combine(DataFolder, prefix & "callouts.csv")
+                                        form.txtIncidentFile.Text = If(incidents, Path.Combine(DataFolder, prefix & "incidents.csv"), "")
+                                        form.txtCalloutFile.Text = If(callouts, Path.Combine(DataFolder, prefix & "callouts.csv"), "")
                                         form.cmdImport.PerformClick()
                                     End Sub)
     End Sub
@@ -49,38 +50,28 @@ Public Class ImportTests
         Assert.Equal(New Date(2020, 3, 4, 3, 0, 0).ToOADate(), CDbl(gaps(3)), 6)
         Assert.Equal("Wednesday", gaps(4))
         Assert.Equal(assigned - Math.Floor(assigned), CDbl(gaps(5)), 6)
+        ' The same files once more: nothing is added twice.
+        ImportTestData(mm)
+        Assert.Contains("Callout S1P1 to incident 1001: already in the database", TestHost.Messages.Last())
+        Assert.Equal(6, TestHost.Query("SELECT * FROM tblIncidentApplianceAssociation").Count)
     End Sub
 
     <Fact>
-    Public Sub IncidentNumbersFollowTheScheme()
-        TestHost.Start()
-        Dim day = New Date(2021, 6, 1).ToOADate()
-        Try
-            Globals.gvIncidentNumberScheme = "NONE"
-            Assert.Equal(77L, frmLoadIncidentData.MakeIncidentNo("77", day))
-            Globals.gvIncidentNumberScheme = "YY"
-            Assert.Equal(2177L, frmLoadIncidentData.MakeIncidentNo("77", day))
-            Globals.gvIncidentNumberScheme = "YYYY"
-            Assert.Equal(202177L, frmLoadIncidentData.MakeIncidentNo("77", day))
-            Globals.gvIncidentNumberScheme = "RETAIN"
-            Assert.Equal(1L, frmLoadIncidentData.MakeIncidentNo("A/77", day))
-            Assert.Equal(2L, frmLoadIncidentData.MakeIncidentNo("B/12", day))
-            Assert.Equal(1L, frmLoadIncidentData.MakeIncidentNo("A/77", day))
-        Finally
-            Globals.gvIncidentNumberScheme = "YY"
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub CalloutGapsAreFilledOnlyWhereChosenAndMissing()
-        Dim mm = TestHost.Start()
-        Dim form As New frmLoadIncidentData(mm)
-        Dim mobilised As Double? = Nothing, inAttendance As Double? = 10.5, released As Double? = Nothing
-        TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::SetReleased$", "Yes")
-        TestHost.Document.SetProfile("WorkloadModeller::CalloutOption::ReleasedGap$", "30")
-        form.ApplyCalloutOptions(1, 10.0, mobilised, inAttendance, released)
-        Assert.False(mobilised.HasValue)
-        Assert.Equal(10.5, inAttendance.Value)
-        Assert.Equal(10.5 + 30 / 1440, released.Value, 9)
+    Public Sub IncidentNumbersFollowTheSchemeAndACalloutFileOnItsOwnFindsItsIncidents()
+        For Each scheme In {"NONE", "YYYY", "RETAIN"}
+            Dim mm = TestHost.Start()
+            Globals.gvIncidentNumberScheme = scheme
+            Try
+                ImportTestData(mm, callouts:=False)
+                ImportTestData(mm, incidents:=False)
+            Finally
+                Globals.gvIncidentNumberScheme = "YY"
+            End Try
+            Dim expected = If(scheme = "NONE", {1001L, 1001, 1002, 1002, 1003, 1005},
+                           If(scheme = "YYYY", {20201001L, 20201001, 20201002, 20201002, 20201003, 20201005}, {1L, 1, 2, 2, 3, 4}))
+            Assert.Equal(expected, TestHost.Query("SELECT IncidentNo FROM tblIncidentApplianceAssociation ORDER BY IncidentNo").Select(Function(r) CLng(r(0))))
+        Next
+        Assert.Equal({"1001", "1001", "1002", "1002", "1003", "1005"},
+                     TestHost.Query("SELECT OriginalIncidentNumber FROM tblIncidentApplianceAssociation ORDER BY IncidentNo").Select(Function(r) CStr(r(0))))
     End Sub
 End Class
