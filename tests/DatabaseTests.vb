@@ -1,10 +1,14 @@
 Imports System.IO
+Imports Talbenor.SIS.GisLink.Library
 Imports Talbenor.WorkloadModeller
 
 Public Class DatabaseTests
     <Fact>
     Public Sub NewDatabaseIsCreatedOpenedAndRemembered()
         TestHost.Start(False)
+        Dim profile = TestHost.LocalPath(TestHost.NewFile(".txt"))
+        TestHost.Document = New MapDocument(profile)
+        ' The database's folder begins with "t", as in "\tmp".
         Dim db = TestHost.NewFile(".mdb")
         TestHost.Click("buttonDatabaseNewClick", TestHost.FileDialogAnswer(db))
         Assert.Empty(TestHost.Messages)
@@ -15,6 +19,13 @@ Public Class DatabaseTests
         Assert.Equal(7, TestHost.Query($"SELECT pk FROM tblShiftSystemElements WHERE ShiftId = {shift(0)}").Count)
         Globals.AuditFile.Flush()
         Assert.Contains("Database created:" & vbTab & db, File.ReadAllText(Globals.AuditFileName))
+        ' The next start reads the remembered database from the same profile file and opens it.
+        TestHost.Document = New MapDocument(profile)
+        Globals.DatabaseName = ""
+        Dim opened As Boolean
+        TestHost.Answering(Sub() opened = Globals.DatabaseOpen(New MapModeller(TestHost.Document)))
+        Assert.True(opened, String.Join("|", TestHost.Messages))
+        Assert.Equal(db, Globals.DatabaseName)
     End Sub
 
     <Fact>

@@ -1,7 +1,7 @@
 ' Part of the host library stand-in: the one in-memory map document behind every MapManager.
 ' Overlays of datasets of items with typed properties and point/line geometry, named lists,
 ' filters, loci, schemas, cursors and the profile strings (kept in a file between runs).
-' Drawing (themes, styles, redraw) is only recorded.
+' Drawing (themes, styles, redraw) is not rebuilt.
 Imports System.Globalization
 Imports System.IO
 Imports System.Data.SQLite
@@ -44,7 +44,7 @@ Namespace Talbenor.SIS.GisLink.Library
         End Function
 
         Public Function HasProperty(name As String) As Boolean
-            Return Properties.ContainsKey(BareName(name)) OrElse GetValue(name) IsNot Nothing
+            Return GetValue(name) IsNot Nothing
         End Function
 
         ''' <summary>A property read by its typed name ("IncidentNo&amp;", "_ox#", "Assigned@").</summary>
@@ -185,8 +185,6 @@ Namespace Talbenor.SIS.GisLink.Library
         Public ReadOnly Property Schemas As New Dictionary(Of String, List(Of SchemaColumn))(StringComparer.OrdinalIgnoreCase)
         ''' <summary>The formulas list attributes were last given (SetListFormula), by attribute name.</summary>
         Public ReadOnly Property AttributeFormulas As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-        ''' <summary>Everything drawn (themes, styles, redraws, commands), in order.</summary>
-        Public ReadOnly Property Drawing As New List(Of String)
         Friend ReadOnly Filters As New Dictionary(Of String, MapFilter)(StringComparer.OrdinalIgnoreCase)
         Friend ReadOnly Cursors As New Dictionary(Of String, MapCursor)(StringComparer.OrdinalIgnoreCase)
         Friend ReadOnly Recordsets As New Dictionary(Of String, Recordset)(StringComparer.OrdinalIgnoreCase)
@@ -213,7 +211,8 @@ Namespace Talbenor.SIS.GisLink.Library
         End Sub
 
         Private Shared Function Unescape(s As String) As String
-            Return s.Replace("\r", vbCr).Replace("\n", vbLf).Replace("\t", vbTab).Replace("\\", "\")
+            Return Text.RegularExpressions.Regex.Replace(s, "\\[\\rnt]",
+                Function(m) If(m.Value = "\r", vbCr, If(m.Value = "\n", vbLf, If(m.Value = "\t", vbTab, "\"))))
         End Function
 
         Public Function GetProfile(key As String, defaultValue As String) As String

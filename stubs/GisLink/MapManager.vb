@@ -1,29 +1,23 @@
 ' Part of the host library stand-in: MapManager and MapModeller, the plug-in's handle on the one
 ' map document. Routing works from the items' coordinates (straight-line length), not from a road
-' network; themes, styles and redraws are only recorded.
+' network; themes, styles and redraws draw nothing.
 Imports System.Globalization
 
 Namespace Talbenor.SIS.GisLink.Library
     Public Class MapManager
         Implements IDisposable
         Public ReadOnly Property Document As MapDocument
-        Public Property Disposed As Boolean
 
         Public Sub New(document As MapDocument)
             Me.Document = document
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            Disposed = True
         End Sub
 
         Private Shared Function Inv(d As Double) As String
             Return d.ToString("R", CultureInfo.InvariantCulture)
         End Function
-
-        Private Sub Record(text As String)
-            Document.Drawing.Add(text)
-        End Sub
 
         ' ---- properties of the application, view, overlays, datasets, schemas and the current item ----
         Private Function GetProperty(comType As Integer, index As Integer, name As String) As Object
@@ -84,7 +78,7 @@ Namespace Talbenor.SIS.GisLink.Library
                 Case 0
                     If d.Current IsNot Nothing Then d.Current.SetValue(name, value)
                 Case 4
-                    If bare = "_ndefaultoverlay" Then d.DefaultOverlay = CInt(value) Else Record($"view {name}={value}")
+                    If bare = "_ndefaultoverlay" Then d.DefaultOverlay = CInt(value)
                 Case 5
                     Dim ov = d.Overlay(index)
                     If ov Is Nothing Then Return
@@ -99,8 +93,6 @@ Namespace Talbenor.SIS.GisLink.Library
                 Case 12
                     If d.CurrentSchema Is Nothing OrElse index < 0 OrElse index >= d.CurrentSchema.Count Then Return
                     If bare = "_description" Then d.CurrentSchema(index).Description = CStr(value)
-                Case Else
-                    Record($"{comType}:{index} {name}={value}")
             End Select
         End Sub
 
@@ -584,12 +576,11 @@ Namespace Talbenor.SIS.GisLink.Library
             Return result.ToString()
         End Function
 
-        ' ---- drawing: recorded only ----
+        ' ---- drawing: not rebuilt, nothing is drawn ----
         Public Sub CreateHotSpotGrid(list As String, s As String, a As Integer, b As Integer, c As Integer, d As Integer,
                                      cellSize As Double, originX As Double, originY As Double, originZ As Double,
                                      bandwidthX As Double, bandwidthY As Double, e As Integer)
             ' The grid itself is not computed; it becomes the current item with the range of its cell values.
-            Record($"HotSpotGrid {list} {cellSize}")
             Dim grid As New MapItem With {.ItemClass = "Grid"}
             grid.Geometry.Add(New List(Of Double()) From {New Double() {originX, originY, originZ}})
             grid.Properties("_MinGridVal") = 0.0
@@ -598,44 +589,34 @@ Namespace Talbenor.SIS.GisLink.Library
         End Sub
 
         Public Sub CreateReliefTheme(colours As String)
-            Record("ReliefTheme " & colours)
         End Sub
 
         Public Sub CreateIndividualTheme(formula As String, entries As Integer)
-            Record($"IndividualTheme {formula} {entries}")
         End Sub
 
         Public Sub CreateRangeTheme(formula As String, entries As Integer)
-            Record($"RangeTheme {formula} {entries}")
         End Sub
 
         Public Sub StoreTheme(name As String)
-            Record("StoreTheme " & name)
         End Sub
 
         Public Sub InsertOverlayTheme(overlay As Integer, theme As String, position As Integer)
-            Record($"InsertOverlayTheme {overlay} {theme}")
         End Sub
 
         Public Sub EnableOverlayTheme(overlay As Integer, position As Integer, enable As Integer)
-            Record($"EnableOverlayTheme {overlay} {enable}")
         End Sub
 
         Public Sub Redraw(flag As Integer)
-            Record("Redraw")
         End Sub
 
         Public Sub EnsureOpenWithin(x1 As Double, y1 As Double, z1 As Double, x2 As Double, y2 As Double, z2 As Double,
                                     scale As Double)
-            Record("EnsureOpenWithin")
         End Sub
 
         Public Sub DoCommand(command As String)
-            Record(command)
         End Sub
 
         Public Sub SetDefaultPrj(crs As String)
-            Record("SetDefaultPrj " & crs)
         End Sub
     End Class
 

@@ -10,19 +10,14 @@ Namespace Talbenor.Licencing
     End Enum
 
     Public Class FeatureLicence
-        Public ReadOnly Property Feature As String
-        Public ReadOnly Property Version As String
         Public Property ErrorString As String = ""
 
         Public Sub New(feature As String, version As String)
-            Me.Feature = feature
-            Me.Version = version
         End Sub
     End Class
 
     Public NotInheritable Class TalbenorLicChecker
         Public Shared Function IsLicensed(licence As FeatureLicence, showMessages As Boolean) As LicCheckResultEnum
-            licence.ErrorString = "No licence is installed"
             Return LicCheckResultEnum.NotLicensedNotInstalled
         End Function
     End Class

@@ -11,15 +11,11 @@ Namespace Global.System.Data.OleDb
     Public Enum OleDbType
         SmallInt = 2
         [Integer] = 3
-        [Single] = 4
         [Double] = 5
-        Currency = 6
         [Date] = 7
         [Boolean] = 11
-        BigInt = 20
         WChar = 130
         VarChar = 200
-        LongVarWChar = 203
     End Enum
 
     Public Class OleDbException
@@ -35,10 +31,6 @@ Namespace Global.System.Data.OleDb
         Public Property ConnectionString As String = ""
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(connectionString As String)
-            Me.ConnectionString = connectionString
         End Sub
 
         Public ReadOnly Property State As ConnectionState
@@ -165,14 +157,13 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Public Class OleDbParameter
-        Public Property ParameterName As String
         Public Property Value As Object
     End Class
 
     Public Class OleDbParameterCollection
         Inherits List(Of OleDbParameter)
         Public Function AddWithValue(parameterName As String, value As Object) As OleDbParameter
-            Dim p As New OleDbParameter With {.ParameterName = parameterName, .Value = value}
+            Dim p As New OleDbParameter With {.Value = value}
             Add(p)
             Return p
         End Function

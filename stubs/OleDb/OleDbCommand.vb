@@ -1,6 +1,7 @@
 ' Part of the Access engine stand-in: commands and readers. Statements are translated from Jet
 ' SQL first; values come back with the CLR types Jet gives (DATE as DateTime, LONG as Integer,
-' SHORT as Short, YESNO as Boolean, COUNT as Integer).
+' SHORT as Short, YESNO as Boolean, COUNT as Integer). ALTER TABLE ... ADD CONSTRAINT is answered 0
+' and does nothing: no constraint is added.
 Imports System.Data.SQLite
 Imports System.Globalization
 Imports System.Text.RegularExpressions
@@ -11,7 +12,6 @@ Namespace Global.System.Data.OleDb
         Public Property CommandText As String = ""
         Public Property Connection As OleDbConnection
         Public Property Transaction As OleDbTransaction
-        Public Property CommandTimeout As Integer = 30
         Public ReadOnly Property Parameters As New OleDbParameterCollection
 
         Public Sub New()
@@ -105,7 +105,10 @@ Namespace Global.System.Data.OleDb
             _reader = command.ExecuteReader()
             Dim items = SelectItems(sql)
             For i = 0 To _reader.FieldCount - 1
-                If Not _names.ContainsKey(_reader.GetName(i)) Then _names(_reader.GetName(i)) = i
+                ' SQLite names a repeated column "VehicleClass:1"; Jet answers to "VehicleClass".
+                For Each name In {_reader.GetName(i), Regex.Replace(_reader.GetName(i), ":\d+$", "")}
+                    If Not _names.ContainsKey(name) Then _names(name) = i
+                Next
                 Dim declared = ""
                 Try
                     declared = _reader.GetDataTypeName(i)
@@ -173,26 +176,12 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
-        Public ReadOnly Property IsClosed As Boolean
-            Get
-                Return _reader.IsClosed
-            End Get
-        End Property
-
-        Public Function GetName(ordinal As Integer) As String
-            Return _reader.GetName(ordinal)
-        End Function
-
         Public Function GetOrdinal(name As String) As Integer
             Dim i As Integer
             If _names.TryGetValue(name, i) Then Return i
             Dim dot = name.LastIndexOf("."c)
             If dot >= 0 AndAlso _names.TryGetValue(name.Substring(dot + 1), i) Then Return i
             Throw New IndexOutOfRangeException(name)
-        End Function
-
-        Public Function IsDBNull(ordinal As Integer) As Boolean
-            Return _reader.IsDBNull(ordinal)
         End Function
 
         ''' <summary>The value as SQLite stores it, before any conversion by declared type.</summary>
@@ -253,22 +242,6 @@ Namespace Global.System.Data.OleDb
                 Return GetValue(GetOrdinal(name))
             End Get
         End Property
-
-        Public Function GetString(ordinal As Integer) As String
-            Return CStr(GetValue(ordinal))
-        End Function
-
-        Public Function GetDateTime(ordinal As Integer) As Date
-            Return CDate(GetValue(ordinal))
-        End Function
-
-        Public Function GetDouble(ordinal As Integer) As Double
-            Return Convert.ToDouble(GetValue(ordinal))
-        End Function
-
-        Public Function GetInt32(ordinal As Integer) As Integer
-            Return Convert.ToInt32(GetValue(ordinal))
-        End Function
 
         Public Sub Close()
             _reader.Close()

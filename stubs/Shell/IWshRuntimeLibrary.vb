@@ -15,11 +15,11 @@ Namespace IWshRuntimeLibrary
         Private Const HeaderSize As Integer = &H4C
         Private Const HasLinkTargetIdList As Integer = 1
         Private Const HasLinkInfo As Integer = 2
-        Public ReadOnly Property FullName As String
+        Private ReadOnly _pathLink As String
         Public Property TargetPath As String = ""
 
         Public Sub New(pathLink As String)
-            FullName = pathLink
+            _pathLink = pathLink
             Dim localPath = pathLink.Replace("\"c, Path.DirectorySeparatorChar)
             If File.Exists(localPath) Then TargetPath = ReadTarget(File.ReadAllBytes(localPath))
         End Sub
@@ -58,7 +58,7 @@ Namespace IWshRuntimeLibrary
                 w.Write(CByte(0))
                 w.Write(CByte(0))
                 w.Write(0)
-                File.WriteAllBytes(FullName.Replace("\"c, Path.DirectorySeparatorChar), ms.ToArray())
+                File.WriteAllBytes(_pathLink.Replace("\"c, Path.DirectorySeparatorChar), ms.ToArray())
             End Using
         End Sub
     End Class
