@@ -117,11 +117,12 @@ Partial Public Class wmWorkbook
                 Return False
         End Select
         '
-        ' Create timestamped filename in the application data directory
+        ' Create timestamped filename in the application data directory, with a random suffix so
+        ' that comparisons started in the same second each get their own file
         '
         _databaseName = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), gvAppFolder)
         Directory.CreateDirectory(_databaseName)
-        _databaseName = Path.Combine(_databaseName, "compWorkFile" & Format(Now(), "yyyyMMddHHmmss") & ".sqlite")
+        _databaseName = Path.Combine(_databaseName, "compWorkFile" & GetViewNumber() & ".sqlite")
         '
         ' Connect to database
         '
