@@ -97,10 +97,6 @@ Public Class FormCopySet
         _parent.newSetName = TextBoxName.Text
         ' With an empty comment, newSetComment keeps the empty value set on load.
         If TextBoxComment.Text <> "" Then
-            'replace any ' with '' (ie sql escape chr)
-            TextBoxComment.Text = TextBoxComment.Text.Replace("'", "''")
-            ' The 255 limit applies after quotes are doubled, so 200 characters containing 60
-            ' quotes become 260 and are cut to 255.
             If TextBoxComment.Text.Length > 255 Then
                 _parent.newSetComment = Strings.Left(TextBoxComment.Text, 255)
             Else

@@ -118,17 +118,18 @@ Public Class FormDeploymentRule
 
     Private Sub ButtonCreate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
                                     Handles ButtonCreate.Click
-        ' Saving deletes the stored entry with this name first, then writes the grid as a new
-        ' entry.
+        ' Saving a grid that loads deletes the stored entry with this name, then writes the grid
+        ' as a new entry.
         If _name <> "" Then
             Dim ruleList As New DeploymentRule("", Nothing)
             ruleList.Name = TextBoxName.Text
             ruleList.Comment = TextBoxComment.Text
             ruleList.incidentField = _incidentColumn
-            deleteModellingSetEntityByName(ModellingSet.DeploymentRules, ruleList.Name)
             Dim complete As Boolean = True
-            If ruleList.loadFromGrid(DataGridViewElements, complete) AndAlso _
-                ruleList.InsertIntoDatabase Then Me.Close()
+            If ruleList.loadFromGrid(DataGridViewElements, complete) Then
+                deleteModellingSetEntityByName(ModellingSet.DeploymentRules, ruleList.Name)
+                If ruleList.InsertIntoDatabase Then Me.Close()
+            End If
         Else
             ' A new set needs a non-blank name that is not already in tblDeploymentRules.
             If String.IsNullOrWhiteSpace(TextBoxName.Text) Then

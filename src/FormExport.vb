@@ -411,7 +411,7 @@ Public Class FormExport
                         cr += 1
                         Dim groupFound As Boolean = False
                         ' number of minutes between in attendance and assigned
-                        Dim response As Double = (calcRdr("InAttendance").tooadate - calcRdr("Assigned").tooadate) * 24 * 60
+                        Dim response As Double = Math.Round((calcRdr("InAttendance").tooadate - calcRdr("Assigned").tooadate) * 24 * 60, 6)
                         Dim iaaVehicleId As String = CType(calcRdr("VehicleId"), String)
 
                         'compare response to requires response for incident category to which base log time is mapped
@@ -430,7 +430,7 @@ Public Class FormExport
                                     If result.IsRelative Then
                                         Dim ResourceInAttendance As Date = Nothing
                                         If GetInAttendanceDateTime(viewName, thisIncident, result.PrecedingAbsolutePosition, ResourceInAttendance) Then
-                                            response = (calcRdr("InAttendance").tooadate - ResourceInAttendance.ToOADate) * 24 * 60
+                                            response = Math.Round((calcRdr("InAttendance").tooadate - ResourceInAttendance.ToOADate) * 24 * 60, 6)
                                         End If
                                     End If
 
@@ -462,7 +462,7 @@ Public Class FormExport
                                     If result.IsRelative Then
                                         Dim ResourceInAttendance As Date = Nothing
                                         If GetInAttendanceDateTime(viewName, thisIncident, result.PrecedingAbsolutePosition, ResourceInAttendance) Then
-                                            response = (calcRdr("InAttendance").tooadate - ResourceInAttendance.ToOADate) * 24 * 60
+                                            response = Math.Round((calcRdr("InAttendance").tooadate - ResourceInAttendance.ToOADate) * 24 * 60, 6)
                                         End If
                                     End If
                                     If Not InsertLifeRiskResult(resTable, thisIncident, cr, result, response, iaaVehicleId, _

@@ -78,11 +78,11 @@ Public Class FormNamedPeriod
             ' name.
             newperiod.Name = TextBoxName.Text
             newperiod.Comment = TextBoxComment.Text
-            ' delete any existing reference to this name from the Modelling Set tables
-            deleteModellingSetEntityByName(ModellingSet.NamedPeriods, newperiod.Name)
             ' If loading or inserting returns False, the form stays open so the rows can be
             ' corrected.
             If newperiod.loadFromGrid(DataGridViewElements) Then
+                ' delete any existing reference to this name from the Modelling Set tables
+                deleteModellingSetEntityByName(ModellingSet.NamedPeriods, newperiod.Name)
                 If newperiod.InsertIntoDatabase() Then
                     Me.Close()
                 End If

@@ -497,7 +497,7 @@ Partial Module Globals
             strSQL.Append(", ")
         End If
 
-        strSQL.Append(CStr(ActualResponse))
+        strSQL.Append(CStr(Math.Round(ActualResponse, 6)))
 
         strSQL.Append(", '")
         strSQL.Append(Replace(VehicleId, "'", "''"))

@@ -491,7 +491,7 @@ Public Class frmResults
 
                 Dim VehicleClass As String = CStr(dr.Item("VehicleClass"))
                 Dim IncidentNo As Long = CLng(dr.Item("IncidentNo"))
-                Dim AttTime As Double = CDbl(dr.Item("AttTime"))
+                Dim AttTime As Double = Math.Round(CDbl(dr.Item("AttTime")), 6)
                 Dim InAtt As Double = CDbl(dr.Item("InAttendance").ToOAdate)
                 Dim VehicleId As String = CStr(dr.Item("PumpId"))
                 ' Add to counter for total number of records
@@ -504,7 +504,7 @@ Public Class frmResults
                         ' InAttendance is an OLE date in days, so multiplying by 24 * 60 gives
                         ' minutes. For example 0.5035 - 0.5000 = 0.0035 days, which is 5.04
                         ' minutes and lands in lag bucket 5.
-                        Dim LagTime As Double = (InAtt - InAtt1) * 24 * 60
+                        Dim LagTime As Double = Math.Round((InAtt - InAtt1) * 24 * 60, 6)
                         ' Int rounds down before CInt, so an attendance of 7.9 minutes is counted
                         ' in bucket 7, the "7-<8" row of the table.
                         Min2 = CInt(Int(AttTime))
@@ -980,7 +980,7 @@ Public Class frmResults
             Dim cmM As OleDb.OleDbCommand = New OleDb.OleDbCommand(sql, gvAccessCn)
             Dim drM As OleDb.OleDbDataReader = cmM.ExecuteReader()
             drM.Read()
-            GetMaxVal = CDbl(drM.Item(0))
+            GetMaxVal = Math.Round(CDbl(drM.Item(0)), 6)
             drM.Close()
             cmM.Dispose()
 

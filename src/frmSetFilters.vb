@@ -300,12 +300,12 @@ Public Class frmSetFilters
         Dim ViewName As String = CreateFilteredView(sis, TableName, False, "")
         If ViewName <> "" Then
             IncidentCount = CountRecords(ViewName)
-            ExecuteSql("DROP VIEW " & ViewName, False)
+            ExecuteSql("DROP VIEW " & ViewName)
 
             ViewName = CreateFilteredView(sis, TableName, True, "")
             If ViewName <> "" Then
                 CalloutCount = CountRecords(ViewName)
-                ExecuteSql("DROP VIEW " & ViewName, False)
+                ExecuteSql("DROP VIEW " & ViewName)
 
 
                 Dim sb As New System.Text.StringBuilder

@@ -14,12 +14,14 @@ Public Class AttendanceTests
     End Sub
 
     Public Shared Function Analyse(mm As Talbenor.SIS.GisLink.Library.MapModeller, Optional stations As Boolean = False,
-                                   Optional coalesced As Boolean = False, Optional lifeRisk As Boolean = False) As ResultsReader
+                                   Optional coalesced As Boolean = False, Optional lifeRisk As Boolean = False,
+                                   Optional standard As Boolean = False) As ResultsReader
         Dim results As New ResultsReader
         Dim form As New frmAttendance(mm)
         TestHost.ShowAndDrive(form, Sub()
-                                        form.rbIncidentType.Checked = Not lifeRisk
+                                        form.rbIncidentType.Checked = Not (lifeRisk OrElse standard)
                                         form.rbLifeRisk.Checked = lifeRisk
+                                        form.rbStandard.Checked = standard
                                         form.CheckBoxStation.Checked = stations
                                         form.RadioButtonIncidentTargets.Checked = coalesced
                                         form.cbTable.SelectedItem = "Historic Data"
@@ -50,6 +52,20 @@ Public Class AttendanceTests
         Assert.Contains("S2|Fire|2|10|1|0", stationRows)
         Assert.Contains("S2|Road|1|10|1|1", stationRows)
         Assert.Equal("Analysis of attendance by Incident Category targets", results.Sheet("Title").Cell(1, 1).GetString())
+    End Sub
+
+    <Fact>
+    Public Sub StandardAnalysisCountsAttendancesAndLagsByWholeMinutes()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        ' Pumps only, so the analysis doesn't ask whether to go on with more than one vehicle class.
+        Globals.ExecuteSql("DELETE FROM tblIncidentApplianceAssociation WHERE VehicleId = 'S2R1'")
+        Dim results = Analyse(mm, standard:=True)
+        ' First appliances in 6, 8 and 6 minutes, a second one in 12 after a lag of 6 (incident
+        ' 1005's owning station is not in tblBases, so the filtered view leaves it out).
+        Assert.Equal(13, results.Rows.Count)
+        Assert.Equal({"5-<6|0|0|0", "6-<7|2|0|1", "7-<8|0|0|", "8-<9|1|0|", "12-<13||1|"},
+                     {5, 6, 7, 8, 12}.Select(Function(m) String.Join("|", results.Rows(m))))
     End Sub
 
     <Fact>

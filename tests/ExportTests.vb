@@ -2,11 +2,14 @@ Imports System.IO
 Imports Talbenor.WorkloadModeller
 
 Public Class ExportTests
-    Private Shared Function Export(mm As Talbenor.SIS.GisLink.Library.MapModeller, extension As String) As String
+    Private Shared Function Export(mm As Talbenor.SIS.GisLink.Library.MapModeller, extension As String,
+                                   Optional attendance As Boolean = False) As String
         Dim output = TestHost.NewFile(extension)
         Dim form As New FormExport(mm)
         TestHost.ShowAndDrive(form, Sub()
-                                        form.RadioButtonExportCallouts.Checked = True
+                                        form.RadioButtonExportCallouts.Checked = Not attendance
+                                        form.RadioButtonExportAttendanceAnalysis.Checked = attendance
+                                        form.RadioButtonIncidentCategories.Checked = True
                                         form.cbTable.SelectedItem = "Historic Data"
                                         form.ButtonExport.PerformClick()
                                     End Sub, TestHost.FileDialogAnswer(output))
@@ -27,6 +30,22 @@ Public Class ExportTests
         Assert.Equal(6, sheet.RangeUsed().RowCount())
         Assert.Equal("S1P1", sheet.Cell(2, 2).GetString())
         Assert.Equal("Export complete", TestHost.Messages.Last())
+    End Sub
+
+    <Fact>
+    Public Sub AResponseOnItsTargetPassesAndOneWithoutATargetIsNotBenchmarked()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        AttendanceTests.SetTargets()
+        ' The road incident's first appliance arrived in exactly 8 minutes: its target is now 8.
+        Globals.ExecuteSql("UPDATE tblIncidentResponseTimes SET ResponseTime = 8 WHERE IncidentCategoryPk = 2 AND VehicleArrivalPosition = 1")
+        Dim lines = File.ReadAllLines(Export(mm, ".csv", True)).Select(Function(l) l.Split(","c).Select(Function(f) f.Trim(""""c)).ToArray()).ToList()
+        Dim column = Function(name As String) Array.IndexOf(lines(0), name)
+        Dim benchmarks = lines.Skip(1).Select(Function(f) f(column("IncidentNo")) & " " & f(column("VehicleId")) & " " & f(column("Benchmark"))).OrderBy(Function(l) l)
+        ' Road incidents have no target for a second appliance.
+        Assert.Equal({"201001 S1P1 PASS", "201001 S2P1 FAIL", "201002 S2P1 PASS", "201002 S2R1 NA", "201003 S1P1 PASS"}, benchmarks)
+        Dim results = AttendanceTests.Analyse(mm)
+        Assert.Equal("Brigade|Road|1|8|1|1|100.0", String.Join("|", results.Rows(2).Take(7)))
     End Sub
 
     <Fact>

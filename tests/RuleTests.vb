@@ -2,6 +2,17 @@ Imports System.Windows.Forms
 Imports Talbenor.WorkloadModeller
 
 Public Class RuleTests
+    ''' <summary>Names a deployment rule and gives it one row: pumps to fires, always.</summary>
+    Private Shared Sub FillRule(form As FormDeploymentRule, name As String, propertyType As String, appliances As String)
+        form.TextBoxName.Text = name
+        Dim row = form.DataGridViewElements.Rows(form.DataGridViewElements.Rows.Add())
+        row.Cells("cbIncidentType").Value = "FIRE"
+        row.Cells("cbPropertyType").Value = propertyType
+        row.Cells("cbNamedPeriod").Value = "Always"
+        row.Cells("cbApplianceClass").Value = "Pump"
+        row.Cells("textNumberAppliances").Value = appliances
+    End Sub
+
     <Fact>
     Public Sub DeploymentRuleIsTestedAgainstTheIncidentsAndStored()
         Dim mm = TestHost.Start()
@@ -11,13 +22,7 @@ Public Class RuleTests
         Dim coverage As New List(Of String)
         Dim form As New FormDeploymentRule(mm)
         TestHost.ShowAndDrive(form, Sub()
-                                        form.TextBoxName.Text = "TwoPumpsToFires"
-                                        Dim row = form.DataGridViewElements.Rows(form.DataGridViewElements.Rows.Add())
-                                        row.Cells("cbIncidentType").Value = "FIRE"
-                                        row.Cells("cbPropertyType").Value = "House"
-                                        row.Cells("cbNamedPeriod").Value = "Always"
-                                        row.Cells("cbApplianceClass").Value = "Pump"
-                                        row.Cells("textNumberAppliances").Value = "2"
+                                        FillRule(form, "TwoPumpsToFires", "House", "2")
                                         form.ButtonTest.PerformClick()
                                         form.ButtonCreate.PerformClick()
                                     End Sub, Sub(f)
@@ -34,6 +39,34 @@ Public Class RuleTests
         Dim stored = TestHost.Query("SELECT entName, incidentType, propertyType, namedPeriod, numAppliances FROM tblDeploymentRules d " &
                                     "JOIN tblDeploymentRuleElements e ON d.entPK = e.entPK").Single()
         Assert.Equal("TwoPumpsToFires|FIRE|House|Always|2", String.Join("|", stored))
+    End Sub
+
+    <Fact>
+    Public Sub AnEditThatIsRefusedKeepsTheStoredPeriodAndRule()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        MoreSetUpTests.MakePeriod("Always", "00:00:00", "23:59:59", {"chkMonday", "chkTuesday", "chkWednesday", "chkThursday", "chkFriday", "chkSaturday", "chkSunday"})
+        Dim rule As New FormDeploymentRule(mm)
+        TestHost.ShowAndDrive(rule, Sub()
+                                        FillRule(rule, "OnePump", Nothing, "1")
+                                        rule.ButtonCreate.PerformClick()
+                                    End Sub)
+        TestHost.Messages.Clear()
+        ' The period's end is set before its start; the rule loses its only row.
+        Dim period As New FormNamedPeriod("Always")
+        TestHost.ShowAndDrive(period, Sub()
+                                          period.DataGridViewElements.Rows(0).Cells("startTime").Value = "10:00:00"
+                                          period.DataGridViewElements.Rows(0).Cells("endTime").Value = "09:00:00"
+                                          period.ButtonCreate.PerformClick()
+                                      End Sub)
+        Dim edit As New FormDeploymentRule(mm, "OnePump")
+        TestHost.ShowAndDrive(edit, Sub()
+                                        edit.DataGridViewElements.Rows.RemoveAt(0)
+                                        edit.ButtonCreate.PerformClick()
+                                    End Sub)
+        Assert.Equal({"End time must be later than start time", "Deployment Rule set does not contain any elements"}, TestHost.Messages)
+        Assert.Single(TestHost.Query("SELECT * FROM tblNamedPeriods p JOIN tblNamedPeriodElements e ON p.entPK = e.entPK WHERE entName = 'Always'"))
+        Assert.Single(TestHost.Query("SELECT * FROM tblDeploymentRules d JOIN tblDeploymentRuleElements e ON d.entPK = e.entPK WHERE entName = 'OnePump'"))
     End Sub
 
     <Fact>

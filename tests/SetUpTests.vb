@@ -9,12 +9,13 @@ Public Class SetUpTests
         Next
     End Sub
 
-    ''' <summary>Answers a FormCopySet dialog with the new name.</summary>
+    ''' <summary>Answers a FormCopySet dialog with the new name and a comment.</summary>
     Private Shared Function CopyAs(name As String) As Action(Of Form)
         Return Sub(f)
                    Dim copy = TryCast(f, FormCopySet)
                    If copy Is Nothing Then Return
                    copy.TextBoxName.Text = name
+                   copy.TextBoxComment.Text = "Bob's set"
                    copy.ButtonOK.PerformClick()
                End Sub
     End Function
@@ -69,6 +70,9 @@ Public Class SetUpTests
         Assert.Equal({"S1", "S2"}, TestHost.Query("SELECT BaseId FROM tblRST_PumpsCopy ORDER BY BaseId").Select(Function(r) CStr(r(0))))
         Assert.Equal({"# Dual Staffing #", "AlwaysCopy"}, TestHost.Query("SELECT ShiftName FROM tblShiftSystems ORDER BY ShiftName").Select(Function(r) CStr(r(0))))
         Assert.Equal(7, TestHost.Query("SELECT * FROM tblShiftSystemElements e JOIN tblShiftSystems s ON e.ShiftId = s.ShiftId WHERE ShiftName = 'AlwaysCopy'").Count)
+        ' The comment is stored as it was typed.
+        Assert.Equal("Bob's set", TestHost.Query("SELECT Comment FROM tblResourceSetTables WHERE TableName = 'tblRST_PumpsCopy'").Single()(0))
+        Assert.Equal("Bob's set", TestHost.Query("SELECT ShiftComment FROM tblShiftSystems WHERE ShiftName = 'AlwaysCopy'").Single()(0))
     End Sub
     <Fact>
     Public Sub SetNamesThatAreEmptyOrTakenAreRefused()
