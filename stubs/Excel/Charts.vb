@@ -4,11 +4,8 @@ Imports Microsoft.Office.Core
 
 Namespace Microsoft.Office.Interop.Excel
     Public Class ChartObjects
-        Public ReadOnly Property Items As New List(Of ChartObject)
         Public Function Add(Left As Double, Top As Double, Width As Double, Height As Double) As ChartObject
-            Dim c As New ChartObject
-            Items.Add(c)
-            Return c
+            Return New ChartObject
         End Function
     End Class
 
@@ -24,7 +21,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property ChartType As XlChartType
         Public Property HasTitle As Boolean
         Public Property HasLegend As Boolean
-        Public Property DataLabels As XlDataLabelsType
         Public ReadOnly Property ChartTitle As New TextHolder
         Public ReadOnly Property Legend As New Legend
         Public ReadOnly Property Shapes As New Shapes
@@ -33,7 +29,6 @@ Namespace Microsoft.Office.Interop.Excel
             Me.Source = Source
         End Sub
         Public Sub ApplyDataLabels(Type As XlDataLabelsType)
-            DataLabels = Type
         End Sub
         Public Function Axes(Optional Type As Object = Nothing, Optional AxisGroup As Object = Nothing) As Object
             If Type Is Nothing OrElse TypeOf Type Is System.Reflection.Missing Then Return _axes
@@ -73,26 +68,18 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Shapes
-        Public ReadOnly Property Items As New List(Of Shape)
-        Private Function Added(kind As String, a As Single, b As Single, c As Single, d As Single) As Shape
-            Dim s As New Shape With {.Kind = kind, .Geometry = {a, b, c, d}}
-            Items.Add(s)
-            Return s
-        End Function
         Public Function AddShape(Type As MsoAutoShapeType, Left As Single, Top As Single, Width As Single, Height As Single) As Shape
-            Return Added("Shape", Left, Top, Width, Height)
+            Return New Shape
         End Function
         Public Function AddLine(BeginX As Single, BeginY As Single, EndX As Single, EndY As Single) As Shape
-            Return Added("Line", BeginX, BeginY, EndX, EndY)
+            Return New Shape
         End Function
         Public Function AddTextbox(Orientation As MsoTextOrientation, Left As Single, Top As Single, Width As Single, Height As Single) As Shape
-            Return Added("Textbox", Left, Top, Width, Height)
+            Return New Shape
         End Function
     End Class
 
     Public Class Shape
-        Public Property Kind As String
-        Public Property Geometry As Single()
         Public Property Name As String = ""
         Public ReadOnly Property TextFrame As New TextFrame
         Public ReadOnly Property Fill As New FillFormat

@@ -7,14 +7,12 @@ Imports ClosedXML.Excel
 
 Namespace Microsoft.Office.Interop.Excel
     Public Class Range
-        Implements IEnumerable
         Private ReadOnly _sheet As _Worksheet
         Public ReadOnly Property Row As Integer
         Public ReadOnly Property Column As Integer
         Friend ReadOnly LastRow As Integer
         Friend ReadOnly LastColumn As Integer
         Friend Property Kind As String = "Cells"
-        Public Property Address As String = ""
         Public Property HorizontalAlignment As Object
         Public Property Orientation As Object
         Public ReadOnly Property Interior As New Interior
@@ -35,7 +33,7 @@ Namespace Microsoft.Office.Interop.Excel
             Dim area = address.Split(","c)(0).Replace("$", "")
             Dim ends = area.Split(":"c)
             Dim a = Cell(ends(0), True), b = Cell(ends(ends.Length - 1), False)
-            Return New Range(sheet, a(0), a(1), b(0), b(1)) With {.Address = address}
+            Return New Range(sheet, a(0), a(1), b(0), b(1))
         End Function
 
         Private Shared Function Cell(reference As String, first As Boolean) As Integer()
@@ -283,10 +281,5 @@ Namespace Microsoft.Office.Interop.Excel
                 Return New Comment(FirstCell.GetComment().Text)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Cells().Select(Function(c) New Range(_sheet, c.Address.RowNumber, c.Address.ColumnNumber,
-                                                         c.Address.RowNumber, c.Address.ColumnNumber)).GetEnumerator()
-        End Function
     End Class
 End Namespace

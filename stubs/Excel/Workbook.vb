@@ -30,7 +30,6 @@ Namespace Microsoft.Office.Interop.Excel
         Friend ReadOnly Book As XLWorkbook
         Public ReadOnly Property Worksheets As Sheets
         Public ReadOnly Property Styles As New Styles
-        Public Property FullName As String = ""
 
         Friend Sub New(book As XLWorkbook, isNew As Boolean)
             Me.Book = book
@@ -56,8 +55,7 @@ Namespace Microsoft.Office.Interop.Excel
                           Optional ConflictResolution As Object = Nothing, Optional AddToMru As Object = Nothing,
                           Optional TextCodepage As Object = Nothing, Optional TextVisualLayout As Object = Nothing,
                           Optional Local As Object = Nothing)
-            FullName = CStr(Filename)
-            Using fs = File.Create(FullName.Replace("\"c, Path.DirectorySeparatorChar))
+            Using fs = File.Create(CStr(Filename).Replace("\"c, Path.DirectorySeparatorChar))
                 Book.SaveAs(fs)
             End Using
         End Sub
@@ -67,7 +65,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Sheets
-        Implements IEnumerable
         Private ReadOnly _book As Workbook
         Private ReadOnly _wrappers As New Dictionary(Of IXLWorksheet, Worksheet)
         Private _next As Integer = 4
@@ -121,10 +118,6 @@ Namespace Microsoft.Office.Interop.Excel
             ws.Sheet.Delete()
             If Active Is ws Then Active = If(Count > 0, Wrap(_book.Book.Worksheet(1)), Nothing)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _book.Book.Worksheets.Select(Function(ws) Wrap(ws)).GetEnumerator()
-        End Function
     End Class
 
     Public Class _Worksheet

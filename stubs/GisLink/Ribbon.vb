@@ -4,9 +4,7 @@ Namespace Talbenor.SIS.GisLink.Library
     <AttributeUsage(AttributeTargets.Class)>
     Public Class GisLinkProgramAttribute
         Inherits Attribute
-        Public ReadOnly Property Name As String
         Public Sub New(name As String)
-            Me.Name = name
         End Sub
     End Class
 
