@@ -207,9 +207,10 @@ Public Class ClassPrioritisations
             _limit = limit
 
             For Each r As DataGridViewRow In dgv.Rows
-                Dim pa As AppliesTo = AppliesEnum(r.Cells(0).Value.ToString)
-                ' Rows whose first cell is not one of the three type names are skipped.
-                If pa <> AppliesTo.Unrecognised Then
+                Dim pa As AppliesTo = AppliesEnum(Convert.ToString(r.Cells(0).Value))
+                ' Rows whose first cell is not one of the three type names, or whose value cell is
+                ' empty, are skipped.
+                If pa <> AppliesTo.Unrecognised AndAlso r.Cells(1).Value IsNot Nothing Then
                     _elements.Add(New prioritisationSetElement(pa, r.Cells(1).Value.ToString))
                 End If
             Next
@@ -217,10 +218,11 @@ Public Class ClassPrioritisations
         End Sub
 
         Public Sub New(ByVal name As String)
+            _elements = New List(Of prioritisationSetElement)
             Dim tmp As List(Of String) = readSingleRecordFromDatabase("tblPrioritisationRules", "entPK, entComment, entParam1", String.Format("entName='{0}'", sqlText(name)), True)
 
-            ' When the name is not found, pk stays -1 and elements stays Nothing, so loops over
-            ' elements would throw. LoadSet still adds such a set.
+            ' When the name is not found, pk stays -1 and elements stays empty, so the set never
+            ' applies. LoadSet still adds such a set.
             If tmp.Count > 0 Then
                 _entityPk = tmp.Item(0)
                 _name = name
