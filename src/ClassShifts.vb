@@ -230,12 +230,15 @@ Public Class ClassShifts
 
                 Dim gotShift As Boolean = False
                 For Each thisShift As shift In _shifts
-                    If thisShift.name = singleShiftName Then
+                    If thisShift.name.ToUpper = singleShiftName.ToUpper Then
                         gotShift = True
                         shiftIdText = thisShift.id.ToString
                     End If
                 Next
-                If gotShift = False Then Return False
+                If gotShift = False Then
+                    cmd.Dispose()
+                    Return False
+                End If
 
             End If
 
@@ -253,6 +256,7 @@ Public Class ClassShifts
                 gvDataReader = cmd.ExecuteReader
 			Catch ex As Exception
 				MsgBox("Error reading tblShiftElements " & vbNewLine & ex.Message, MsgBoxStyle.Critical, gvMsgBoxTitle)
+				cmd.Dispose()
 				Return False
 			End Try
 
@@ -400,6 +404,7 @@ Public Class ClassShifts
             conTransaction.Commit()
         Catch ex As Exception
             conTransaction.Rollback()
+            MsgBox("Error deleting shift " & vbNewLine & ex.Message, MsgBoxStyle.Critical, gvMsgBoxTitle)
         End Try
         cmd.Dispose()
 
@@ -478,15 +483,25 @@ Public Class ClassShifts
             ''Get the shift Id for the NEW shift when saved, put back into the NEW shift struct 
             Dim shiftId As Integer = Globals.insertShiftName(shiftName, shiftComment)
 
-            For Each thisElement As shiftElement In _elements
+            For i As Integer = 0 To _elements.Count - 1
 
+                Dim thisElement As shiftElement = _elements.Item(i)
                 ' Only elements of the unsaved shift, id -1, are written under the newly obtained
                 ' id.
                 If thisElement.shiftId = -1 Then
                     insertShiftElement(shiftId, thisElement.dayOfWeek, DateTime.FromOADate(thisElement.startTime), DateTime.FromOADate(thisElement.endTime), thisElement.reactionTime, thisElement.availability)
                     thisElement.shiftId = shiftId
+                    _elements.Item(i) = thisElement
                 End If
 
+            Next
+
+            For i As Integer = 0 To _shifts.Count - 1
+                If _shifts.Item(i).id = -1 Then
+                    Dim thisShift As shift = _shifts.Item(i)
+                    thisShift.id = shiftId
+                    _shifts.Item(i) = thisShift
+                End If
             Next
 
         End If
@@ -524,14 +539,14 @@ Public Class ClassShifts
 
     End Sub
 	''' <summary>
-	''' Values are appended with their current-culture text form, and the times are quoted as
-	''' strings for the database to parse.
+	''' The reaction time is appended in invariant-culture form, other values with their
+	''' current-culture text form, and the times are quoted as strings for the database to parse.
 	''' </summary>
 	Private Sub insertShiftElement(ByVal shiftId As Integer, ByVal dayName As String, ByVal startTime As DateTime, ByVal endTime As DateTime, ByVal reactionTime As Double, ByVal availability As Integer)
 		Dim strSQL As StringBuilder
 		strSQL = New StringBuilder
 		strSQL.Append("INSERT INTO tblShiftSystemElements (ShiftElementReactionTime, ShiftId, ShiftElementStart, ShiftElementEnd, ShiftElementDayOfWeek, ShiftElementAvailability) VALUES ( ")
-		strSQL.Append(CStr(reactionTime))
+		strSQL.Append(reactionTime.ToString(System.Globalization.CultureInfo.InvariantCulture))
 		strSQL.Append(", ")
 		strSQL.Append(CStr(shiftId))
 		strSQL.Append(", '")
@@ -584,6 +599,12 @@ Public Class ClassShifts
 				topMostMsgBox("Reaction time not valid", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, gvMsgBoxTitle)
 				Return False
 			End Try
+			Try
+				Dim av As Integer = CType(row.Cells("Availability").Value, Integer)
+			Catch ex As Exception
+				topMostMsgBox("Availability not valid", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, gvMsgBoxTitle)
+				Return False
+			End Try
 		Next
 
 		Dim shiftId As Integer = _getShiftId(shiftName)
@@ -613,6 +634,8 @@ Public Class ClassShifts
 				thiselement.endTime = timeOnlyFromDateTimeString(CStr(row.Cells("End").Value))
 				thiselement.reactionTime = CType(row.Cells("Reaction").Value, Double)
 				thiselement.availability = CType(row.Cells("Availability").Value, Integer)
+				If thiselement.availability < 0 Then thiselement.availability = 0
+				If thiselement.availability > 100 Then thiselement.availability = 100
 				_elements.Add(thiselement)
 			End If
         Next
