@@ -95,6 +95,8 @@ Public Class DeploymentRule
         End While
       End If
     Catch ex As Exception
+      If rdr IsNot Nothing Then rdr.Close()
+      If cmd IsNot Nothing Then cmd.Dispose()
       MsgBox("Error reading tblDeploymentRuleElements " & vbNewLine & ex.Message,
              MsgBoxStyle.Critical, gvMsgBoxTitle)
       Return False
