@@ -578,14 +578,14 @@ Public Class FormBatch
     ' Serialize to the xml file
     Dim serializer As New XmlSerializer(GetType(List(Of BatchOperation)), New XmlRootAttribute("Batch"))
     ' Open the xml file
-    Using fs As FileStream = File.Open(fileName, FileMode.Create, FileAccess.Write)
-      Try
+    Try
+      Using fs As FileStream = File.Open(fileName, FileMode.Create, FileAccess.Write)
         serializer.Serialize(fs, batchOps)
         status = True
-      Catch ex As Exception
-        topMostMsgBox(ex.Message, vbOKOnly, vbExclamation, gvMsgBoxTitle)
-      End Try
-    End Using
+      End Using
+    Catch ex As Exception
+      topMostMsgBox(ex.Message, vbOKOnly, vbExclamation, gvMsgBoxTitle)
+    End Try
 
     Return status
 
