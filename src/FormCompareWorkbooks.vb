@@ -80,7 +80,7 @@ Public Class FormCompareWorkbooks
         'Get the location of the user selected Excel file that will be the workbook to use as a report model
         Dim workbook As New wmWorkbook
         Dim lastPath As String = _sis.GetProfileStr("WorkloadModeller::Excel::LastPath$", "")
-        Dim dlgFileLoad As New OpenFileDialog()
+        Using dlgFileLoad As New OpenFileDialog()
         With dlgFileLoad
             .CheckFileExists = True
             .CheckPathExists = True
@@ -96,6 +96,7 @@ Public Class FormCompareWorkbooks
                 workbook.openWorkbook(filePath)
             End If
         End With
+        End Using
 
         Return workbook
     End Function
