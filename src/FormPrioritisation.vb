@@ -150,7 +150,7 @@ Public Class FormPrioritisation
                             DataGridView1.Rows.Add(nrow) ' add new row
                             Dim rowIndex = DataGridView1.RowCount - 1
                             DataGridView1.Rows(rowIndex).Cells(0).Value = ClassPrioritisations.AppliesString(ClassPrioritisations.AppliesTo.IncidentNumber)
-                            DataGridView1.Rows(rowIndex).Cells(1).Value = num
+                            DataGridView1.Rows(rowIndex).Cells(1).Value = CStr(i)
                         End If
 
                     Else

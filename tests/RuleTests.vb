@@ -80,12 +80,15 @@ Public Class RuleTests
                                         form.TextBoxLimit.Text = "10"
                                         form.ComboBoxIncidentCodes.SelectedItem = "FIRE"
                                         form.ButtonAddIncidentCode.PerformClick()
+                                        ' The same number, first with a leading zero.
+                                        form.TextBoxIncidentNumbers.Text = "01001 1001"
+                                        form.ButtonAddIncidentNumbers.PerformClick()
                                         form.ButtonCreate.PerformClick()
                                     End Sub)
-        Assert.Equal({"'FiresFirst' saved"}, TestHost.Messages)
+        Assert.Equal({"The following were not added to the grid" & vbCrLf & "1001", "'FiresFirst' saved"}, TestHost.Messages)
         Dim stored = TestHost.Query("SELECT entName, entParam1, appliesType, appliesTo FROM tblPrioritisationRules d " &
-                                    "JOIN tblPrioritisationRuleElements e ON d.entPK = e.entPK").Single()
-        Assert.Equal("FiresFirst|10|Incident type|FIRE", String.Join("|", stored))
+                                    "JOIN tblPrioritisationRuleElements e ON d.entPK = e.entPK ORDER BY appliesType")
+        Assert.Equal({"FiresFirst|10|Incident number|1001", "FiresFirst|10|Incident type|FIRE"}, stored.Select(Function(r) String.Join("|", r)))
     End Sub
 End Class
 
