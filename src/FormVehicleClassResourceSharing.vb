@@ -79,9 +79,13 @@ Public Class FormVehicleClassResourceSharing
                 Dim vehicleClassPk As Integer = drResource("VehicleClassPk")
                 Dim resourcedBy As Integer = drResource("ResourcedBy")
                 ' is this a Vehicle Class to be resourced ?
-                _vehicleClasses.getNameFromPk(vehicleClassPk)
+                Dim vcName As String = _vehicleClasses.getNameFromPk(vehicleClassPk)
                 ' is this the resource for this vehicle class ?
-                _vehicleClasses.getNameFromPk(resourcedBy)
+                Dim resName As String = _vehicleClasses.getNameFromPk(resourcedBy)
+                If vcName = "" Or resName = "" Then
+                    _messages.Add(String.Format("VehicleClassPk={0}, ResourcedBy={1}", vehicleClassPk, resourcedBy))
+                    Continue While
+                End If
 
                 Dim newRow As DataGridViewRow = New DataGridViewRow
 
@@ -89,9 +93,9 @@ Public Class FormVehicleClassResourceSharing
                 ' The row added above sits just over the grid's blank new-row line. For example,
                 ' after the first Add, Count is 2 and the added row is at index 0.
                 Dim rowtoset As Integer = DataGridViewResourceSharing.Rows.Count - 2
-                ' A pk with no loaded class shows as "".
-                DataGridViewResourceSharing.Rows(rowtoset).Cells("ComboBoxVehicleClass").Value = _vehicleClasses.getNameFromPk(vehicleClassPk)
-                DataGridViewResourceSharing.Rows(rowtoset).Cells("ComboBoxResourcedBy").Value = _vehicleClasses.getNameFromPk(resourcedBy)
+                ' A pk with no loaded class has been reported and skipped above.
+                DataGridViewResourceSharing.Rows(rowtoset).Cells("ComboBoxVehicleClass").Value = vcName
+                DataGridViewResourceSharing.Rows(rowtoset).Cells("ComboBoxResourcedBy").Value = resName
             End While
         End If
 
