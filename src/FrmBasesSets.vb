@@ -113,7 +113,7 @@ Public Class frmBasesSets
                 End If
 
                 Dim oSB As New System.Text.StringBuilder
-                Dim comment As String = Me.txtComment.Text.Replace("'", "''")
+                Dim comment As String = Me.txtComment.Text
                 If comment <> "" Then
                     If Len(comment) > 255 Then
                         comment = Microsoft.VisualBasic.Left(comment, 255)
@@ -121,16 +121,17 @@ Public Class frmBasesSets
                     oSB.Append("INSERT INTO tblStationSetTables (TableName, Comment) VALUES ('")
                     oSB.Append(sBaseSetName)
                     oSB.Append("','")
-                    oSB.Append(comment)
+                    oSB.Append(comment.Replace("'", "''"))
                     oSB.Append("')")
                 Else
                     oSB.Append("INSERT INTO tblStationSetTables (TableName) VALUES ('")
                     oSB.Append(sBaseSetName)
                     oSB.Append("')")
                 End If
-                Call ExecuteSql(oSB.ToString, True, 0)
-                AuditFileWrite("Created SS Table '" & sBaseSetName & "' with " & iCount & " rows", True)
-                MsgBox("Stations Set created" & " (" & iCount & " stations)", MsgBoxStyle.Information, gvMsgBoxTitle)
+                If ExecuteSql(oSB.ToString, True, 0) = True Then
+                    AuditFileWrite("Created SS Table '" & sBaseSetName & "' with " & iCount & " rows", True)
+                    MsgBox("Stations Set created" & " (" & iCount & " stations)", MsgBoxStyle.Information, gvMsgBoxTitle)
+                End If
 
             Else
                 Call ExecuteSql("DROP TABLE " & sBaseSetName, False, 0)
