@@ -228,7 +228,7 @@ Partial Module Globals
 					currentvariablename = UCase(Trim(tagRe.Match(thisLine).Groups("Setting").ToString))
 					Dim currentvalue As String
 					currentvalue = Trim(valueRe.Match(thisLine).Groups("Value").ToString)
-					If currentvalue.StartsWith("""") Then
+					If currentvalue.Length > 1 AndAlso currentvalue.StartsWith("""") Then
 						' This removes the first and last characters, so "North Area" in quotes
 						' becomes North Area.
 						currentvalue = currentvalue.Substring(1, currentvalue.Length - 2)
@@ -262,7 +262,7 @@ Partial Module Globals
 		'tagRe: Match, starting at beginning of line, word characters, optional whitespace then equals sign (not part of match)
 		tagRe = New Text.RegularExpressions.Regex("^\s*(?<Setting>\w+)\s*=")
         'valueRe: Match, equals sign, optional whitespace, actual value (word and/or non-white characters), optional whitespace, end of line (not part of match)
-        valueRe = New Text.RegularExpressions.Regex("=\s*(?<Value>[\w\S]+)\s*$")
+        valueRe = New Text.RegularExpressions.Regex("=\s*(?<Value>([\w\S]+|"".+""))\s*$")
 
 		Do
 			thisLine = oStream.ReadLine()
@@ -275,6 +275,9 @@ Partial Module Globals
 					Dim currentvalue As String
 					currentvalue = Trim(valueRe.Match(thisLine).Groups("Value").ToString)
 
+					If currentvalue.Length > 1 AndAlso currentvalue.StartsWith("""") Then
+						currentvalue = currentvalue.Substring(1, currentvalue.Length - 2)
+					End If
 					If UCase(currentvariablename) = UCase(ParameterName) Then
 						' An empty ParameterValue asks only whether the name is present.
 						If ParameterValue = "" Then
