@@ -308,6 +308,10 @@ Partial Module Globals
                         Else
                             typesString.Append("#")
                         End If
+                    Case OleDbType.Boolean
+                        typesString.Append("&")
+                    Case OleDbType.Single, OleDbType.Currency
+                        typesString.Append("#")
                     Case Else
                         MsgBox("Data type not mapped: " & CStr(schemaDataTable.Rows.Item(i)("DATA_TYPE")), MsgBoxStyle.Critical, gvMsgBoxTitle)
                 End Select
@@ -326,6 +330,7 @@ Partial Module Globals
 
         If XCol < 0 Or YCol < 0 Then
             MsgBox("View/table contains no co-ordinate fields", MsgBoxStyle.Critical, gvMsgBoxTitle)
+            Exit Function
         End If
 
         If sisLib.sisDefineRecordset(sis, "SisRs", "ADO;" & AccessConString, _
@@ -538,9 +543,9 @@ Partial Module Globals
 
             nNow_Hour = CInt(Mid(WellalorData, gvDateHourStartPos, gvDateHourLen))
             nNow_Minute = CInt(Mid(WellalorData, gvDateMinuteStartPos, gvDateMinuteLen))
-            ' The seconds test uses the fixed length 16, not gvDateSecondStartPos. Strings of 16
-            ' characters or fewer get 00 seconds.
-            If Len(WellalorData) > 16 Then nNow_Second = CInt(Mid(WellalorData, gvDateSecondStartPos, gvDateSecondLen))
+            ' The seconds test uses gvDateSecondStartPos. Strings that do not reach it get 00
+            ' seconds.
+            If Len(WellalorData) >= gvDateSecondStartPos Then nNow_Second = CInt(Mid(WellalorData, gvDateSecondStartPos, gvDateSecondLen))
 
         End If
 

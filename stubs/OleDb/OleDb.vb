@@ -11,7 +11,9 @@ Namespace Global.System.Data.OleDb
     Public Enum OleDbType
         SmallInt = 2
         [Integer] = 3
+        [Single] = 4
         [Double] = 5
+        Currency = 6
         [Date] = 7
         [Boolean] = 11
         WChar = 130
