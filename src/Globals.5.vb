@@ -267,9 +267,9 @@ Partial Module Globals
             gvAccessCn.Open()
         End If
 
+        Dim acmd As New OleDbCommand(SQLString, gvAccessCn)
+        Dim ardr As OleDbDataReader = Nothing
         Try
-            Dim acmd As New OleDbCommand(SQLString, gvAccessCn)
-            Dim ardr As OleDbDataReader
             ardr = acmd.ExecuteReader
             While ardr.Read
                 Dim lResponseCategory As String = Nothing
@@ -322,7 +322,11 @@ Partial Module Globals
             ardr.Close()
             acmd.Dispose()
         Catch Ex As Exception
+            ReturnValue = False
             MsgBox("Error getting response times: " & vbCrLf & Ex.Message, MsgBoxStyle.Critical, gvMsgBoxTitle)
+        Finally
+            If ardr IsNot Nothing AndAlso Not ardr.IsClosed Then ardr.Close()
+            acmd.Dispose()
         End Try
         Return ReturnValue
     End Function

@@ -243,6 +243,12 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
+        Public ReadOnly Property IsClosed As Boolean
+            Get
+                Return _reader.IsClosed
+            End Get
+        End Property
+
         Public Sub Close()
             _reader.Close()
             _command.Dispose()
