@@ -57,9 +57,13 @@ Partial Module Globals
                 sCmd.Dispose()
             Else
                 GetVehicleClassDetails = False
+                sReader.Close()
+                sCmd.Dispose()
             End If
         Catch ex As Exception
             GetVehicleClassDetails = False
+            If sReader IsNot Nothing Then sReader.Close()
+            If sCmd IsNot Nothing Then sCmd.Dispose()
         End Try
     End Function
 
@@ -284,6 +288,8 @@ Partial Module Globals
             sCmd.Dispose()
             Return True
         Catch ex As Exception
+            If sReader IsNot Nothing Then sReader.Close()
+            If sCmd IsNot Nothing Then sCmd.Dispose()
             MsgBox("Error retrieving '" & BaseId & "' from tblBases" & vbCrLf & ex.Message, MsgBoxStyle.Critical, gvMsgBoxTitle)
             Return False
         End Try
@@ -332,6 +338,8 @@ Partial Module Globals
                 sCmd.Dispose()
                 GetShiftDetails = True
             Catch ex As Exception
+                If sReader IsNot Nothing Then sReader.Close()
+                If sCmd IsNot Nothing Then sCmd.Dispose()
                 MsgBox("Error retrieving '" & ShiftId & "' from tblShiftSystems" & vbCrLf & ex.Message, MsgBoxStyle.Critical, gvMsgBoxTitle)
                 GetShiftDetails = False
             End Try
@@ -402,18 +410,17 @@ Partial Module Globals
         GetDateRangeAssigned(dateStart, dateEnd, TableName)
 
         'get the total number of days assigned in DaysCount(0)
-        '(if all the assigned incidents were assigned within the same day DateDiff returns 0,
-        'so that range is counted as one day)
+        '(DateDiff counts the midnights crossed, so one is added to include the final date;
+        'a range within the same day is counted as one day)
         DaysCount(0) = DateDiff(DateInterval.Day, dateStart, dateEnd)
         ' Date.MinValue means GetDateRangeAssigned left the dates unset (no Assigned values, or a
         ' failed query), so every count stays 0.
-        If DaysCount(0) = 0 AndAlso dateStart <> Date.MinValue Then DaysCount(0) = 1
+        If dateStart <> Date.MinValue Then DaysCount(0) += 1
 
         'now loop through every individual date, find the dayOfWeek and increment the respective day of the week count
         For day = 0 To DaysCount(0) - 1
-            ' DateDiff counts the midnights crossed, so the end date is only counted when both
-            ' dates fall on the same day. Example: 2 Jan 08:00 to 5 Jan 20:00 gives 3, and the
-            ' loop counts 2, 3 and 4 Jan. Weekday returns 1 for Sunday through 7 for Saturday,
+            ' Both the start and end dates are counted. Example: 2 Jan 08:00 to 5 Jan 20:00
+            ' gives 4, and the loop counts 2, 3, 4 and 5 Jan. Weekday returns 1 for Sunday through 7 for Saturday,
             ' which matches the array indices.
             dayOfweek = Weekday(DateAdd(DateInterval.Day, day, dateStart))
             DaysCount(dayOfweek) += 1
@@ -438,9 +445,11 @@ Partial Module Globals
             gvAccessCn.Open()
         End If
 
+        Dim dbCmd As OleDb.OleDbCommand = Nothing
+        Dim dbReader As OleDb.OleDbDataReader = Nothing
         Try
-            Dim dbCmd As OleDb.OleDbCommand = New OleDb.OleDbCommand(sSql, gvAccessCn)
-            Dim dbReader As OleDb.OleDbDataReader = dbCmd.ExecuteReader()
+            dbCmd = New OleDb.OleDbCommand(sSql, gvAccessCn)
+            dbReader = dbCmd.ExecuteReader()
 
             dbReader.Read()
             ' If the table has no Assigned values, Min and Max come back null, this assignment
@@ -450,6 +459,8 @@ Partial Module Globals
             dbReader.Close()
             dbCmd.Dispose()
         Catch ex As Exception
+            If dbReader IsNot Nothing Then dbReader.Close()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             MsgBox("Error getting Assigned date range from table: " & TableName & vbCrLf & ex.Message, MsgBoxStyle.Critical, gvMsgBoxTitle)
         End Try
     End Sub
