@@ -805,8 +805,9 @@ Partial Module Globals
         Dim rcDatabase As String = Nothing
 
         ' Each table name must be at least seven characters long, because the first seven are cut
-        ' off. Returns Nothing when the model's inputs cannot be read.
-        If getModelInputs(modelName, calloutTable, appliancesTable, stationsTable, rcDatabase) Then
+        ' off. Returns Nothing when the model's inputs cannot be read or a name is shorter.
+        If getModelInputs(modelName, calloutTable, appliancesTable, stationsTable, rcDatabase) AndAlso
+                calloutTable.Length >= 7 AndAlso appliancesTable.Length >= 7 AndAlso stationsTable.Length >= 7 Then
             toolTip = String.Format("Callouts: {1}{0}Applncs: {2}{0}Stations: {3}",
                                     vbNewLine,
                                     calloutTable.Substring(7, calloutTable.Length - 7),
