@@ -556,7 +556,7 @@ Partial Module Globals
             End If
         End If
 
-        If Not AccessColumnExists("tblIncidentCategories", "UuDayRGB") Then
+        If gvCompatHasIncidentCategories AndAlso Not AccessColumnExists("tblIncidentCategories", "UuDayRGB") Then
             If Not ExecuteSql("ALTER TABLE tblIncidentCategories ADD COLUMN UuDayRGB TEXT (11)") Then
                 Return False
             End If
