@@ -13,7 +13,7 @@ Public Class GridTimeControl
         End Get
         Set(ByVal value As System.Windows.Forms.DataGridViewCell)
             ' Ensure that the cell used for the template is a CalendarCell type cell.
-            If Not value Is Nothing AndAlso Not value.GetType().IsAssignableFrom(GetType(CalendarCell)) Then
+            If Not value Is Nothing AndAlso Not GetType(CalendarCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must be a CalendarCell")
             End If
             MyBase.CellTemplate = value
@@ -51,7 +51,7 @@ Public Class CalendarCell
             If (Len(Me.Value.ToString()) = 8) Then  'time value 00:00:00
                 ' A bare "HH:mm:ss" string is given the OLE Automation zero date. Its ToOADate
                 ' integer part is then 0, and only the time fraction remains.
-                ctl.Value = CDate("#30/12/1899 " & Me.Value & "#")
+                ctl.Value = DateTime.FromOADate(0).Add(CDate(Me.Value.ToString()).TimeOfDay)
             Else
                 ctl.Value = CDate(Me.Value)
             End If
