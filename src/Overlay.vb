@@ -155,7 +155,7 @@ Public Class Overlay
                 _sis.SetOverlaySchema(_overlayNo, "OverlaySchema")
 
                 ' also add it to the class in memory
-                _schemaColumns.Clear()
+                If Not IsNothing(_schemaColumns) Then _schemaColumns.Clear()
                 getSchemaColumns(_overlayNo)
             End If
         End If
