@@ -330,7 +330,7 @@ Public Class DeploymentRuleElement
     ''' </summary>
     Private Function hasWildCard(ByVal value As String) As Boolean
         ' The class lists the characters used by the VB Like operator: * ? # [ ] ! -.
-        Return Regex.IsMatch(value, "[\*\?\[\]!-#]")
+        Return Regex.IsMatch(value, "[\*\?\[\]!\-#]")
     End Function
 
     ''' <summary>
@@ -345,10 +345,11 @@ Public Class DeploymentRuleElement
     ''' returns a vb regular expression pattern for the string value, replacing vb wildcards with equivalent regexp wildcards
     ''' </summary>
     Private Function makeRegexWildCardPattern(ByVal value As String) As String
-        Dim workingvalue As String = value
-        workingvalue = workingvalue.Replace("*", ".*")
-        workingvalue = workingvalue.Replace("?", ".{1}")
-        workingvalue = workingvalue.Replace("#", "\d*")
+        Dim workingvalue As String = Regex.Escape(value)
+        workingvalue = workingvalue.Replace("\*", ".*")
+        workingvalue = workingvalue.Replace("\?", ".{1}")
+        workingvalue = workingvalue.Replace("\#", "\d")
+        workingvalue = workingvalue.Replace("\[", "[")
         Return String.Format("^{0}$", workingvalue)
     End Function
 
