@@ -141,6 +141,7 @@ Public Class ExcelFormatOptions
             Exit Sub
         End Try
 
+        Try
         While aReader.Read()
             If Not IsDBNull(aReader.Item("UuDayRGB")) Then
                 Dim incidentCategoryType As String = CStr(aReader.Item("UuDayRGB"))
@@ -168,8 +169,10 @@ Public Class ExcelFormatOptions
                 End If
             End If
         End While
-        aReader.Close()
-        conversionCommand.Dispose()
+        Finally
+            aReader.Close()
+            conversionCommand.Dispose()
+        End Try
     End Sub
 
     Public Function IncidentCategoryR(ByVal incidentCategory As String) As Integer
