@@ -84,6 +84,7 @@ Public Class frmApplianceRequestSets
             'Something went wrong with the view creation process,
             'so abort now without trying to do anything else
             '==============================================================
+            ExecuteSql("DROP VIEW " & callOutsView, True, 0)
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
@@ -112,8 +113,8 @@ Public Class frmApplianceRequestSets
             & ", HistoricVehicleId TEXT(255)" _
             & ", LifeRiskCategory TEXT(255)" _
             & " ) "
-        ' The table is created before either population path runs. If population fails, it is left
-        ' in place without a catalogue row or indexes.
+        ' The table is created before either population path runs. If population fails, it is
+        ' dropped again.
         ExecuteSql(SQL, True, 0)
 
         ' Despite its name, this holds the success of whichever branch runs, historic or
@@ -149,8 +150,8 @@ Public Class frmApplianceRequestSets
             bCreateFromHistoric = populatePrescribedSet(incidentsView, callOutsView, TableName, ComboBoxDeploymentRules.Text)
         End If
 
-        ' Only a successful population is catalogued and indexed. The views are dropped, the audit
-        ' entry written and the form closed either way.
+        ' Only a successful population is catalogued and indexed. The views are dropped either way;
+        ' the audit entry is written and the form closed only on success.
         If bCreateFromHistoric Then
             'Create ART comment and add record in tblApplianceRequestTables
             Dim sb As New StringBuilder
@@ -263,6 +264,14 @@ Public Class frmApplianceRequestSets
         SQL = "DROP VIEW " & callOutsView
         ExecuteSql(SQL, True, 0)
 
+        If Not bCreateFromHistoric Then
+            'Population did not complete, so remove the new table and keep the form open
+            SQL = "DROP TABLE " & TableName
+            ExecuteSql(SQL, False, 0)
+            Cursor.Current = Cursors.Default
+            Exit Sub
+        End If
+
         'Write to the audit file the creation action
         AuditFileWrite("Created AR Table '" & TableName & "' with the following filters:", True)
         WriteFiltersToAuditFile(sis)
@@ -274,8 +283,7 @@ Public Class frmApplianceRequestSets
 
         Cursor.Current = Cursors.Default
 
-        ' The form closes after every Create that gets past the view checks, whether or not the
-        ' table was populated.
+        ' The form closes after every Create whose table was populated.
         Me.Close()
     End Sub
 
@@ -443,15 +451,14 @@ Public Class frmApplianceRequestSets
                     propertyType = rgr.Item("PropertyType")
                 End If
 
-                ' A null Start stays DateTime.MinValue and still reaches the rule, because the
-                ' IsNothing test below is applied to a DateTime value and is never true.
+                ' A null Start stays DateTime.MinValue and is skipped by the test below.
                 Dim Start As DateTime = DateTime.MinValue
                 If Not IsDBNull(rgr.Item("Start")) Then
                     Start = rgr.Item("Start")
                 End If
 
                 ' need something ot work with
-                If (IsNothing(Start) = False) Then
+                If (Start <> DateTime.MinValue) Then
                     Dim appliances As New List(Of Integer)
 
                     ' is the incident in the rule - and how many callouts should there be
@@ -587,9 +594,11 @@ Public Class frmApplianceRequestSets
 
                             SQL = insString.ToString & insValues.ToString
                             ' A failed insert stops the run and returns False, so the caller skips
-                            ' the catalogue row and indexes. Rows already inserted stay in the
-                            ' table.
+                            ' the catalogue row and indexes and drops the table.
                             If (ExecuteSql(SQL, True, 0) = False) Then
+                                rgr.Close()
+                                cmd.Dispose()
+                                ProgressBar1.Visible = False
                                 Return False
                             End If
                             calloutCount += 1 ' track a callout added
