@@ -155,6 +155,7 @@ Public Class frmAttendance
             Dim frmNew As New frmResults(sis)
             frmNew.StartPosition = FormStartPosition.CenterScreen
             frmNew.ShowDialog()
+            frmNew.Dispose()
         Else
             ' In batch modes nothing is calculated here. Setting DialogResult closes the form when
             ' it was opened with ShowDialog, and this happens only once an Excel file is chosen.
