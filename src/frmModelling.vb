@@ -139,6 +139,7 @@ Public Class frmModelling
         Dim frmPredictionOptions As New frmPredictionOptions(_sis)
         frmPredictionOptions.StartPosition = FormStartPosition.CenterScreen
         frmPredictionOptions.ShowDialog()
+        frmPredictionOptions.Dispose()
     End Sub
 
     Private Sub cbARTables_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) _
@@ -237,5 +238,6 @@ Public Class frmModelling
         Dim frmAdvanced As New FormTurnoutAdvanced(_sis)
         frmAdvanced.StartPosition = FormStartPosition.CenterParent
         frmAdvanced.ShowDialog()
+        frmAdvanced.Dispose()
     End Sub
 End Class
