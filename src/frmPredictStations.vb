@@ -134,9 +134,10 @@ Public Class frmPredictStations
     End Sub
 
     Private Sub cmdOptions_Click(sender As Object, e As EventArgs) Handles cmdOptions.Click
-        Dim fOptions As New frmPredictionOptions(sis)
-        fOptions.StartPosition = FormStartPosition.CenterScreen
-        fOptions.ShowDialog()
+        Using fOptions As New frmPredictionOptions(sis)
+            fOptions.StartPosition = FormStartPosition.CenterScreen
+            fOptions.ShowDialog()
+        End Using
     End Sub
 
 
