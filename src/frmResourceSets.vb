@@ -288,6 +288,8 @@ Public Class frmResourceSets
                         If ExecuteSql(sql.ToString, True, 0) Then RecsAdded += 1 Else success = False : Exit For
                     Next
                 Next
+            Else
+                Exit Sub
             End If
 
             If success Then
@@ -299,11 +301,12 @@ Public Class frmResourceSets
                 End If
 
                 Dim sql2 As New System.Text.StringBuilder
-                Dim comment As String = txtComment.Text.Replace("'", "''")
+                Dim comment As String = txtComment.Text
 
                 If comment <> "" Then
-                    ' The 255-character cap is applied after quotes are doubled.
+                    ' The 255-character cap is applied before quotes are doubled.
                     If Len(comment) > 255 Then comment = Microsoft.VisualBasic.Left(comment, 255)
+                    comment = comment.Replace("'", "''")
                     sql2.Append("INSERT INTO tblResourceSetTables (TableName, Comment) VALUES ('")
                     sql2.Append(TableName)
                     sql2.Append("','")
@@ -477,7 +480,7 @@ Public Class frmResourceSets
                 dg.Rows(RowCount).Cells("Prioritisation").Value = cboAccessRd("Prioritisation")
             End If
 
-            Dim vehicleClass As String = CStr(cboAccessRd("VehicleClass"))
+            Dim vehicleClass As String = If(IsDBNull(cboAccessRd("VehicleClass")), "", CStr(cboAccessRd("VehicleClass")))
 
             If Not IsDBNull(cboAccessRd("ShiftSystem")) Then
                 Dim shift As String = CStr(cboAccessRd("ShiftSystem"))
