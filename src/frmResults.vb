@@ -169,6 +169,12 @@ Public Class frmResults
                     Catch ex As Exception
                         topMostMsgBox("Error executing SQL: " & sqlSpider & vbNewLine & ex.Message, MessageBoxButtons.OK, _
                                       MessageBoxIcon.Error, gvMsgBoxTitle)
+                        frmP.Close()
+                        sisSetInt(sis, 4, 0, "_bRedraw&", -1)
+                        If ViewToUse <> "" And Globals.DeleteTempView = True Then
+                            Globals.ExecuteSql("DROP VIEW " & ViewToUse, True, 0)
+                        End If
+                        Cursor.Current = Cursors.Default
                         Exit Sub
                     End Try
 
@@ -185,13 +191,11 @@ Public Class frmResults
                     ' the BaseId changes, the whole list is stamped with the previous station's id
                     ' in StationId$ and then emptied; the stamp has to come before EmptyList.
                     Do While drSpider.Read
-                        incX = CDbl(drSpider.Item("IncidentX"))
-                        incY = CDbl(drSpider.Item("IncidentY"))
 
                         'check we have coordinates for both B and I. 
-                        If IsDBNull(drSpider.Item("BaseId")) Or IsDBNull(drSpider.Item("BaseX")) Or IsDBNull(drSpider.Item("BaseY")) Then
+                        If IsDBNull(drSpider.Item("IncidentX")) Or IsDBNull(drSpider.Item("IncidentY")) Or IsDBNull(drSpider.Item("BaseId")) Or IsDBNull(drSpider.Item("BaseX")) Or IsDBNull(drSpider.Item("BaseY")) Then
                             'if not, add this station to the end of the audit file. We'll only expect one line per station so check before adding it.
-                            If Not IsDBNull(drSpider.Item("BaseId")) Then
+                            If Not IsDBNull(drSpider.Item("BaseId")) AndAlso (IsDBNull(drSpider.Item("BaseX")) Or IsDBNull(drSpider.Item("BaseY"))) Then
                                 ' A row without a BaseId or without base coordinates draws no
                                 ' line. A station is reported once however many of its rows lack
                                 ' coordinates, and rows with no BaseId are skipped without a
@@ -209,6 +213,8 @@ Public Class frmResults
                             thisBaseId = CStr(drSpider.Item("BaseId"))
                             baseX = CDbl(drSpider.Item("BaseX"))
                             baseY = CDbl(drSpider.Item("BaseY"))
+                            incX = CDbl(drSpider.Item("IncidentX"))
+                            incY = CDbl(drSpider.Item("IncidentY"))
                             'Once we see a change to a new base, empty the previous list and start a new one.
                             If thisBaseId <> lastBaseId Then
                                 'Empty the previous list
@@ -1600,7 +1606,7 @@ Public Class frmResults
                             Else
                                 lvi.SubItems.Add(CStr(rt.Target))
                             End If
-                            Dim whereClause As String = "ResponseCategory='" & rt.Category & "' AND TargetPosition=" & CStr(rt.Position)
+                            Dim whereClause As String = "ResponseCategory='" & rt.Category.Replace("'", "''") & "' AND TargetPosition=" & CStr(rt.Position)
                             Dim numInTarget As Integer = Globals.CountRecordsEx(ResultsTable, "ActualResponse", whereClause, meanLocal, stdevLocal, minLocal, maxLocal)
                             'Need to get the median separately as includes a sub query for sql server
                             medianLocal = GetMedian(ResultsTable, "ActualResponse", whereClause, numInTarget)
@@ -1608,7 +1614,7 @@ Public Class frmResults
                             ' A unit is in target when ActualResponse <= TargetTime, so one
                             ' exactly on its target passes. For example, 45 of 60 gives 75.0 once
                             ' AddStatValues formats it.
-                            Dim numMetTarget As Integer = Globals.CountRecords(ResultsTable & " WHERE ResponseCategory='" & rt.Category _
+                            Dim numMetTarget As Integer = Globals.CountRecords(ResultsTable & " WHERE ResponseCategory='" & rt.Category.Replace("'", "''") _
                                                             & "' AND TargetPosition=" & CStr(rt.Position) & " AND [ActualResponse]<=[TargetTime]")
                             lvi.SubItems.Add(CStr(numMetTarget))
                             Dim performance As Double = 0.0
@@ -2896,7 +2902,7 @@ Public Class frmResults
 
                         If incidentTargetNotNone = True Then
 
-                            Dim responseTime As Double = 0.0
+                            Dim responseTime As Double = (endDateTimeMilSepNoIncVeh - chooseAs) * 24 * 60
 
                             ' Get the response time for THIS unit
                             If responseTargetForThisIncidentAndCurrentUnit.IsRelative Then
