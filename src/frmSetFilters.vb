@@ -61,14 +61,18 @@ Public Class frmSetFilters
         txtStation.Text = sisGetProfileStr(sis, "WorkloadModeller::Filters::FilterStationOwningIncident$", "")
         txtVehicle.Text = sisGetProfileStr(sis, "WorkloadModeller::Filters::FilterVehicle$", "")
 
-        ' An unreadable stored date leaves the picker at its default. If the first date throws,
-        ' the second is never loaded.
+        ' An unreadable stored date leaves the picker at its default. Each date is read on its
+        ' own, so one that throws does not stop the other.
         Try
             Dim sDate As String
             sDate = sisGetProfileStr(sis, "WorkloadModeller::Filters::FilterDateOnAfter$", "")
             If sDate <> "" Then
                 dtpOnAfter.Value = DateFromAccessDate(sDate)
             End If
+        Catch ex As Exception
+        End Try
+        Try
+            Dim sDate As String
             sDate = sisGetProfileStr(sis, "WorkloadModeller::Filters::FilterDateBefore$", "")
             If sDate <> "" Then
                 dtpBefore.Value = DateFromAccessDate(sDate)
@@ -205,8 +209,8 @@ Public Class frmSetFilters
 
     ''' <summary>
     ''' Turns the picker's Long-format text into an Access date literal, month first inside #
-    ''' delimiters. Example: "05 March 2024" becomes "#03/05/2024#". Only the first three
-    ''' space-separated tokens are examined, and fewer than three throws.
+    ''' delimiters. Example: "05 March 2024" becomes "#03/05/2024#". Every space-separated
+    ''' token is examined with commas trimmed, and a weekday name is skipped.
     ''' </summary>
     Private Function AccessDateFromTimePicker(ByVal dtpValue As String) As String
         Dim Arr() As String = Split(dtpValue, " ")
@@ -218,11 +222,11 @@ Public Class frmSetFilters
         Dim val As String
         Dim MO As String
 
-        For n As Integer = 0 To 2
-            val = Arr(n)
+        For n As Integer = 0 To Arr.GetUpperBound(0)
+            val = Arr(n).Trim(","c)
             If Not IsNumeric(val) Then
                 ' The month matches on its first three letters, ignoring case. If a later
-                ' non-numeric token is not a month, a message is shown but the earlier match is
+                ' non-numeric token is neither a month nor a weekday, a message is shown but the earlier match is
                 ' kept.
                 MO = UCase(VB.Left(val, 3))
                 Select Case MO
@@ -250,14 +254,15 @@ Public Class frmSetFilters
                         M = "#11/"
                     Case "DEC"
                         M = "#12/"
+                    Case "MON", "TUE", "WED", "THU", "FRI", "SAT", "SUN"
                     Case Else
                         MsgBox("Invalid month in 'AccessDateFromTimePicker'", MsgBoxStyle.Critical, gvMsgBoxTitle)
                 End Select
             End If
         Next
 
-        For n As Integer = 0 To 2
-            val = Arr(n)
+        For n As Integer = 0 To Arr.GetUpperBound(0)
+            val = Arr(n).Trim(","c)
             ' A numeric token of up to two digits is the day and one of exactly four is the year.
             ' Any part that is not found keeps its "mm", "dd" or "yy" placeholder.
             If IsNumeric(val) And Len(val) <= 2 Then
@@ -265,8 +270,8 @@ Public Class frmSetFilters
             End If
         Next
 
-        For n As Integer = 0 To 2
-            val = Arr(n)
+        For n As Integer = 0 To Arr.GetUpperBound(0)
+            val = Arr(n).Trim(","c)
             If IsNumeric(val) And Len(val) = 4 Then
                 Y = val & "#"
             End If
@@ -442,6 +447,7 @@ Public Class frmSetFilters
                 Exit Sub
             End If
 
+            If sInds <> "" Then
             For i As Integer = 0 To IndsArr.GetUpperBound(0)
                 query = CStr("UPDATE tblIncidents SET SpatiallyIncluded = " & ExcludeText & " WHERE IncidentNo = " & IndsArr(i))
 
@@ -449,6 +455,7 @@ Public Class frmSetFilters
                     Exit Sub
                 End If
             Next
+            End If
 
             txtSpatial.Text = ""
 

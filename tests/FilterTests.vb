@@ -54,5 +54,10 @@ Public Class FilterTests
         Assert.StartsWith("In the historic data..." & vbCrLf & "2 are included by the mask, and" & vbCrLf & "2", TestHost.Messages.Last())
         Assert.Equal({"201001|-1", "201002|0", "201003|-1", "201005|0"},
                      TestHost.Query("SELECT IncidentNo, SpatiallyIncluded FROM tblIncidents ORDER BY IncidentNo").Select(Function(r) r(0) & "|" & r(1)))
+        ' An area round every incident leaves none outside it.
+        area.Geometry(0) = New List(Of Double()) From {New Double() {0, 0, 0}, New Double() {9000, 0, 0}, New Double() {9000, 9000, 0}, New Double() {0, 9000, 0}}
+        Dim again As New frmSetFilters(mm)
+        TestHost.ShowAndDrive(again, Sub() again.cmdSetSpatialFilter.PerformClick())
+        Assert.StartsWith("In the historic data..." & vbCrLf & "4 are included by the mask, and" & vbCrLf & "0", TestHost.Messages.Last())
     End Sub
 End Class
