@@ -96,13 +96,13 @@ Public Class frmSetLifeRisk
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub cbOverlays_SelectedValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbOverlays.SelectedValueChanged
+        Dim s As String = sisLib.sisGetProfileStr(sis, "WorkloadModeller::LifeRisk::LifeRiskProperty$", "")
         sisLib.PopulateSchemaComboWithFormula(sis, cbProperties, sisLib.GetOverlayNoFromName(sis, cbOverlays.Text, False), True)
         ' The property is cleared and then the saved one is restored if the new overlay has it.
         ' Otherwise the saved property is forgotten so it cannot point at a column that no longer
         ' exists.
         cbProperties.Text = ""
         sisLib.sisSetProfileStr(sis, "WorkloadModeller::LifeRisk::LifeRiskOverlayName$", cbOverlays.Text)
-        Dim s As String = sisLib.sisGetProfileStr(sis, "WorkloadModeller::LifeRisk::LifeRiskProperty$", "")
         If NameInCombo(cbProperties, s) Then
             cbProperties.Text = s
         Else
@@ -157,16 +157,16 @@ Public Class frmSetLifeRisk
 
         ' This lets the progress bar and wait cursor paint before the long update starts.
         Application.DoEvents()
-        ' clear any existing life risk categories
-        sql = "UPDATE tblIncidents SET LifeRiskCategory = Null"
-        ' Every category is cleared first, so incidents that match nothing in this run end up Null
-        ' and are counted as "null" in the summary.
-        ExecuteSql(sql, False, 0)
         ' load the viewpoints for the incidents into a temporary overlay
         n = LoadViewPointsOverlay(sis, "tblIncidents", "Assigning Life Risks", False)
         ' A negative overlay number means the temporary incident overlay could not be created, and
         ' no categories are assigned.
         If n > -1 Then
+            ' clear any existing life risk categories
+            sql = "UPDATE tblIncidents SET LifeRiskCategory = Null"
+            ' Every category is cleared first, so incidents that match nothing in this run end up Null
+            ' and are counted as "null" in the summary.
+            ExecuteSql(sql, False, 0)
             ' create formula for life risk category
             FormulaColumn = ContainerFormula(sisLib.sisGetProfileStr(sis, "WorkloadModeller::LifeRisk::LifeRiskOverlayName$", ""), _
                             sisLib.sisGetProfileStr(sis, "WorkloadModeller::LifeRisk::LifeRiskProperty$", ""))
@@ -203,7 +203,7 @@ Public Class frmSetLifeRisk
                     ' example, record 250 of 1000 gives 25. The bar is raised, and DoEvents
                     ' called, only when the percentage grows, so the UI is pumped at most about a
                     ' hundred times.
-                    pcOut = CInt(Int((recNo) / (count) * 100))
+                    If count > 0 Then pcOut = CInt(Int((recNo) / (count) * 100))
                     If pcOut > prgBar1.Value Then
                         prgBar1.Value = pcOut
                         Application.DoEvents()
@@ -239,7 +239,7 @@ Public Class frmSetLifeRisk
                 ' load SpatialKey + LifeRiskCategories from tblLifeRiskSpatialDefinition
                 LoadLifeRiskAreas(LifeRiskAreas)
                 Do
-                    pcOut = CInt(Int((recNo) / (count) * 100))
+                    If count > 0 Then pcOut = CInt(Int((recNo) / (count) * 100))
                     If pcOut > prgBar1.Value Then
                         prgBar1.Value = pcOut
                         Application.DoEvents()
