@@ -3,6 +3,7 @@ Imports Talbenor.SIS.GisLink.Library
 Imports System.Data.OleDb
 Imports System.Text
 Imports System.Text.RegularExpressions
+Imports System.Globalization
 
 
 Public Class frmStoredCostsCreateDb
@@ -661,7 +662,7 @@ Public Class frmStoredCostsCreateDb
 
                     ' The percent becomes a length multiplier. For example, 20 gives "1.2", so
                     ' routingLength# = _length# * 1.2 on links inside the zones.
-                    Dim expMultiple As String = CStr((1 + (speedReductionPercent / 100)))
+                    Dim expMultiple As String = (1 + (speedReductionPercent / 100)).ToString(CultureInfo.InvariantCulture)
                     sisLib.sisSetListFormula(sis, "listLinks", alternativeRoadLengthAttribute, "_length# * " + expMultiple)
                     ' UrbanSpeed& -1 flags the links inside the zones. They are reset to 0 before
                     ' each run.
@@ -881,6 +882,12 @@ Public Class frmStoredCostsCreateDb
                       True)
 
         SqliteExecute("DELETE FROM tblRouteFormula WHERE RowId=" & FormulaId,
+                      True)
+
+        SqliteExecute("DELETE FROM tblCalcProgress WHERE FormulaId=" & FormulaId,
+                      True)
+
+        SqliteExecute("DELETE FROM tblVehicleClassMapping WHERE FormulaId=" & FormulaId,
                       True)
 
         PopulateRoutingFormulaListView(ListViewFormula)
@@ -1367,6 +1374,10 @@ Public Class frmStoredCostsCreateDb
         Else
             topMostMsgBox("Error selecting incident source", MessageBoxButtons.OK, MessageBoxIcon.Error, gvMsgBoxTitle)
             progressDialogue.Close()
+            sisLib.sisEmptyList(sis, "stations")
+            sisLib.sisRemoveOverlay(sis, stationOverlayNo)
+            ButtonCalculate.Enabled = True
+            Cursor.Current = Cursors.Default
             Exit Sub
         End If
         ' Both ToId in full mode and the unroutable records read IncidentNo&, so the incident
@@ -1374,6 +1385,11 @@ Public Class frmStoredCostsCreateDb
         If Not schemaContainsIncidentNo(incidentOverlay) Then
             topMostMsgBox("tblIncidents.IncidentNo is not defined as Long Integer", MessageBoxButtons.OK, MessageBoxIcon.Error, gvMsgBoxTitle)
             progressDialogue.Close()
+            sisLib.sisEmptyList(sis, "stations")
+            sisLib.sisRemoveOverlay(sis, stationOverlayNo)
+            sisLib.sisRemoveOverlay(sis, incidentOverlay - 1)
+            ButtonCalculate.Enabled = True
+            Cursor.Current = Cursors.Default
             Exit Sub
         End If
 
@@ -1637,7 +1653,7 @@ Public Class frmStoredCostsCreateDb
 
                         Try
                             'Save progress
-                            cmd.CommandText = "INSERT INTO tblCalcProgress VALUES ( '" & Replace(currentStationId, "'", "''") & "', " & listFormulaPk(PreferenceCostNo).ToString & ", " & SizeIncidentList.ToString & ", " & NumRouted.ToString & ", " & MultiRouteSeconds.ToString & ", " & SaveSeconds.ToString & ")"
+                            cmd.CommandText = "INSERT INTO tblCalcProgress VALUES ( '" & Replace(currentStationId, "'", "''") & "', " & listFormulaPk(PreferenceCostNo).ToString & ", " & SizeIncidentList.ToString & ", " & NumRouted.ToString & ", " & MultiRouteSeconds.ToString(CultureInfo.InvariantCulture) & ", " & SaveSeconds.ToString(CultureInfo.InvariantCulture) & ")"
                             cmd.ExecuteNonQuery()
                         Catch ex As Exception
                         End Try
@@ -1657,9 +1673,13 @@ Public Class frmStoredCostsCreateDb
                         If count > 0 Then
                             For listIndex As Integer = 0 To count - 1
                                 sisLib.sisOpenList(sis, "notRoutedTo", listIndex)
-                                nonRoutablePoints.Add(sisLib.sisGetInt(sis, 0, 0, "IncidentNo&"),
-                                       sisLib.sisGetFlt(sis, 0, 0, "_ox#"),
-                                       sisLib.sisGetFlt(sis, 0, 0, "_oy#"))
+                                If nodeToNode Then
+                                    AddNodeIncidentsAsUnroutable(nonRoutablePoints, sisLib.sisGetInt(sis, 0, 0, "NodeId&"))
+                                Else
+                                    nonRoutablePoints.Add(sisLib.sisGetInt(sis, 0, 0, "IncidentNo&"),
+                                           sisLib.sisGetFlt(sis, 0, 0, "_ox#"),
+                                           sisLib.sisGetFlt(sis, 0, 0, "_oy#"))
+                                End If
                             Next
                         End If
                         sisLib.sisEmptyList(sis, "routedTo")
@@ -1678,6 +1698,12 @@ Public Class frmStoredCostsCreateDb
 
                         topMostMsgBox(sb.ToString, MessageBoxButtons.OK, MessageBoxIcon.Error, gvMsgBoxTitle)
                         progressDialogue.Close()
+                        sisLib.sisEmptyList(sis, "stations")
+                        sisLib.sisEmptyList(sis, "incidents")
+                        sisLib.sisRemoveOverlay(sis, stationOverlayNo)
+                        sisLib.sisRemoveOverlay(sis, incidentOverlay - 1)
+                        ButtonCalculate.Enabled = True
+                        Cursor.Current = Cursors.Default
                         sisLib.sisSetInt(sis, 4, 0, "_bRedraw&", -1)
                         Exit Sub
 
@@ -1755,6 +1781,20 @@ Public Class frmStoredCostsCreateDb
         Return CountRecords(sb.ToString())
 
     End Function
+
+    Private Sub AddNodeIncidentsAsUnroutable(ByVal points As NonRoutablePoints, ByVal nodeId As Integer)
+
+        Using nodeCmd As Data.SQLite.SQLiteCommand = _sqliteConnection.CreateCommand()
+            nodeCmd.CommandText = "SELECT IncidentNo, IncidentX, IncidentY FROM tblIncidentNode WHERE NodeId=@nodeId"
+            nodeCmd.Parameters.AddWithValue("@nodeId", nodeId.ToString)
+            Using rec As Data.SQLite.SQLiteDataReader = nodeCmd.ExecuteReader
+                Do While rec.Read
+                    points.Add(CInt(rec.GetString(0)), rec.GetDouble(1), rec.GetDouble(2))
+                Loop
+            End Using
+        End Using
+
+    End Sub
 
     Private Sub ButtonOpenExisting_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOpenExisting.Click
 
@@ -2223,8 +2263,8 @@ Public Class frmStoredCostsCreateDb
                     Try
                         InsCmd.CommandText = "INSERT INTO tblIncidentNode (IncidentNo, NodeId, IncidentX, IncidentY, " _
                                         + "SnapX, SnapY, SnapDistance) VALUES ( '" & IncidentNo & "', '" & SnappedNodeId & "', " _
-                                        + X.ToString & ", " & Y.ToString & ", " _
-                                        + Xp.ToString & ", " & Yp.ToString & ", " & SnapDist.ToString & ")"
+                                        + X.ToString(CultureInfo.InvariantCulture) & ", " & Y.ToString(CultureInfo.InvariantCulture) & ", " _
+                                        + Xp.ToString(CultureInfo.InvariantCulture) & ", " & Yp.ToString(CultureInfo.InvariantCulture) & ", " & SnapDist.ToString(CultureInfo.InvariantCulture) & ")"
                         InsCmd.ExecuteNonQuery()
                     Catch ex As Exception
                     End Try
