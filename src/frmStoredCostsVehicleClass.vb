@@ -23,8 +23,8 @@ Public Class frmStoredCostsVehicleClass
 
     Private Sub frmStoredCostsVehicleClass_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sqlstring As String
-        Dim oCmd As OleDbCommand
-        Dim dr As OleDbDataReader
+        Dim oCmd As OleDbCommand = Nothing
+        Dim dr As OleDbDataReader = Nothing
         Dim sFormula As List(Of String)
 
         sqlstring = "SELECT VehicleClassPk, VehicleClass " & _
@@ -54,6 +54,8 @@ Public Class frmStoredCostsVehicleClass
             dr.Close()
             oCmd.Dispose()
         Catch ex As Exception
+            If dr IsNot Nothing Then dr.Close()
+            If oCmd IsNot Nothing Then oCmd.Dispose()
             MsgBox("Error executing " & sqlstring & vbNewLine & ex.Message, _
                    vbCritical, gvMsgBoxTitle)
             ' Exits before the expressions load, so the expression combo stays empty.
