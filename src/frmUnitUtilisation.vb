@@ -546,6 +546,9 @@ Public Class frmUnitUtilisation
                                 MsgBox(strMessage.ToString, MsgBoxStyle.Critical, Globals.gvMsgBoxTitle)
                                 PrgForm.Close()
                                 PrgForm = Nothing
+                                reader.Close()
+                                sisSetInt(Me.sis, 4, 0, "_bRedraw&", -1)
+                                Globals.ExecuteSql("DROP TABLE " & MaterialisedView, False, 0)
                                 Exit Sub
                             End Try
                             ArrAssociationDates.Add(vehicleId)
@@ -595,8 +598,8 @@ Public Class frmUnitUtilisation
                     If PrgForm.prgBar.Value < PrgForm.prgBar.Maximum Then
                         PrgForm.prgBar.Value = PrgForm.prgBar.Value + 1
                         System.Windows.Forms.Application.DoEvents()
-                        BreakCount = 0
                     End If
+                    BreakCount = 0
                     System.Windows.Forms.Application.DoEvents()
                     ' Cancel is only checked every BreakAfter slots. Leaving the inner loop here
                     ' is followed by leaving the day loop just below.
@@ -1244,8 +1247,12 @@ Public Class frmUnitUtilisation
             Next i
             ' This is the sample standard deviation, dividing by n - 1. Worked example: for values
             ' 2 and 4 the mean is 3 and the SD is sqrt((1 + 1) / 1) = 1.41. With one value the
-            ' result is 0 / 0, which is NaN for a Double.
-            StandardDeviation = (TotalDiffsSquared / (NumValues - 1)) ^ 0.5
+            ' SD is given as 0.
+            If NumValues > 1 Then
+                StandardDeviation = (TotalDiffsSquared / (NumValues - 1)) ^ 0.5
+            Else
+                StandardDeviation = 0
+            End If
         End If
 
     End Sub
@@ -1486,7 +1493,7 @@ Public Class frmUnitUtilisation
     End Sub
 
     Private Sub cmdCalculate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCalculate.Click
-        Dim TableName As String = Me.cbTable.SelectedItem.ToString
+        Dim TableName As String = If(Me.cbTable.SelectedItem Is Nothing, "", Me.cbTable.SelectedItem.ToString)
         If TableName = "" Then
             MsgBox("Please select table to analyse", MsgBoxStyle.Exclamation, Globals.gvMsgBoxTitle)
             Exit Sub
@@ -1626,6 +1633,8 @@ Public Class frmUnitUtilisation
         End Try
 
         ExWb.Close()
+        xl.Quit()
+        If System.Runtime.InteropServices.Marshal.IsComObject(xl) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xl)
 
     End Sub
 
