@@ -94,8 +94,8 @@ Public Class frmViewName
     End Sub
     ''' <summary>
     ''' Returns True once the name passes the checks and the user has not declined an overwrite,
-    ''' whatever the insert outcome. Returns False on a blank, reserved or invalid name, a declined
-    ''' overwrite, or a failed CREATE TABLE. FlgOk only decides whether the overlay is loaded.
+    ''' whatever the callsign insert outcome. Returns False on a blank, reserved or invalid name, a declined
+    ''' overwrite, or a failed CREATE TABLE or SELECT INTO. FlgOk only decides whether the overlay is loaded.
     ''' </summary>
     Private Function CreateTable(ByVal NewTableName As String, ByVal createOverlay As Boolean, ByVal Callsigns As Boolean, ByVal withHotspots As Boolean) As Boolean
         'Creates the View
@@ -209,6 +209,7 @@ Public Class frmViewName
                         FlgOk = ExecuteSql(Insertstr.ToString(), True)
                         'delete the view
                         ExecuteSql("DROP VIEW " & aliasIncidents, False)
+                        If Not FlgOk Then Exit Function
                     End If
 
                     If FlgOk Then
@@ -253,7 +254,7 @@ Public Class frmViewName
             Label1.Enabled = False
         End If
 
-        ' Runs after the handlers, which enable the hotspot box whenever its table box is ticked.
+        ' Runs after the handlers, which may enable a hotspot box whose overlay box is disabled.
         ' The hotspot box is usable only when its overlay box is both ticked and enabled.
         CheckBoxAddHotspotsIncidents.Enabled = chkAddOverlay.Checked And chkAddOverlay.Enabled
         ' The hotspot box starts ticked only when the overlay box is ticked, whatever the stored
@@ -284,7 +285,7 @@ Public Class frmViewName
             txtViewName.Enabled = True
             chkAddOverlay.Enabled = True
             Label1.Enabled = True
-            CheckBoxAddHotspotsIncidents.Enabled = True
+            CheckBoxAddHotspotsIncidents.Enabled = chkAddOverlay.Checked
         Else
             txtViewName.Enabled = False
             chkAddOverlay.Enabled = False
