@@ -25,9 +25,11 @@ Public Class listOfVehicleClasses
             topMostMsgBox("Error executing " & sql & vbCrLf & ex.Message, MessageBoxButtons.OK, MessageBoxIcon.Error, gvMsgBoxTitle & " / listOfVehicleClasses()")
             ' If the query fails, the error is shown and items stays empty, so every lookup
             ' returns its not-found value.
+            cmd.Dispose()
             Exit Sub
         End Try
 
+        Try
         If dr.HasRows Then
             Dim vehicleClassPk As Integer
             Dim vehicleClassName As String
@@ -96,9 +98,10 @@ Public Class listOfVehicleClasses
                 End If
             End While
         End If
-
-        dr.Close()
-        cmd.Dispose()
+        Finally
+            dr.Close()
+            cmd.Dispose()
+        End Try
     End Sub
 
     ''' <summary>
