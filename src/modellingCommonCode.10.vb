@@ -359,9 +359,10 @@ Partial Module modellingCommonCode
         filter = filter.Replace(stReplace & stsearch, "")
         If filter = stOld Then
             'try again to extract the leading entry
-            filter = filter.Replace(stsearch, "")
+            filter = filter.Replace(stsearch & stReplace, "")
         End If
         If filter = stOld Then
+            filter = filter.Replace(stsearch, "")
         End If
     End Sub
 
