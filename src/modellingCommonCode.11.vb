@@ -190,6 +190,7 @@ Partial Module modellingCommonCode
         Dim cmd = New OleDbCommand(cmdString, Globals.gvAccessCn)
         Dim rs As OleDbDataReader = cmd.ExecuteReader
         TotalCallouts = 0
+        Try
 
         Dim iCandidate As Integer       ' for loop on candidate stations
         ' Loop through all jobs to see what station responds to which incident
@@ -314,8 +315,10 @@ Partial Module modellingCommonCode
         ' NumCallouts counts every record read, dropped ones included, so the table holds
         ' NumCallouts minus Dropped rows.
         NumCallouts = TotalCallouts
-        rs.Close()
-        cmd.Dispose()
+        Finally
+            rs.Close()
+            cmd.Dispose()
+        End Try
         ds.Tables.Add(ApplianceData)
         Return ds
     End Function
@@ -542,6 +545,9 @@ Partial Module modellingCommonCode
                                  MessageBoxButtons.YesNo, MessageBoxIcon.Question, Globals.gvMsgBoxTitle) = MsgBoxResult.No Then
                     Return False
                 End If
+            Else
+                rs.Close()
+                cmd.Dispose()
             End If
 
             ' Lists categories that have no response time for the first arriving appliance
@@ -566,6 +572,9 @@ Partial Module modellingCommonCode
                                  MessageBoxButtons.YesNo, MessageBoxIcon.Question, Globals.gvMsgBoxTitle) = MsgBoxResult.No Then
                     Return False
                 End If
+            Else
+                rs.Close()
+                cmd.Dispose()
             End If
 
         Catch ex As Exception
