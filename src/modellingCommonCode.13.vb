@@ -38,7 +38,7 @@ Partial Friend Module modellingCommonCode
         Dim vehicleIdSoFar As Integer = -1
         Dim baseIdSoFar As String = ""
         Dim baseXSoFar As Double = 0.0
-        Dim baseYSoFar As Integer = 0
+        Dim baseYSoFar As Double = 0.0
         For Each base In baseList
             If base.BaseId = baseId Then
                 Continue For
