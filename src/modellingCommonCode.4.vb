@@ -234,6 +234,10 @@ Partial Module modellingCommonCode
                                     ExecuteSql(sqlText, True, 0)
                                 End If
                             End If
+                        Else
+                            ' Up to the watermark the earlier result stands. A failed throw also
+                            ' moved AppReleased forward, so that vehicle is already excluded.
+                            CheckVehiclePoolForVehicleAvailable = True
                         End If
                         ' Save this state, since we can end up coming through here several times before we use the vehicle, until the next cover change
                         SetVehicleAvailabilityWatermarkInPool(Appliances, A.AppId, bookedUntilDate, availabilityHit)
