@@ -609,6 +609,7 @@ Partial Module modellingCommonCode
                                 FoundClosestNonRespBase = thisBestBase
                                 FoundClosestNonRespDelay = thisBestReactionTime
                                 foundClosestNonRespVehClass = VehicleClass
+                                FoundClosestNonRespRouteQueryCompat = thisBestRouteQueryCompat
                             End If
                         End If
                     End If 'potential test on candidate vehicle
@@ -931,9 +932,9 @@ Partial Module modellingCommonCode
                 ' Vehicles already free all count as a zero wait, so among them only travel time
                 ' decides.
                 If timeSince < 0 Then timeSince = 0
-                ' A vehicle whose wait exceeds the current best's wait is skipped before its
-                ' travel time is considered.
-                If timeSince <= timeDiff Then 'checks time whether system needs to stream line and checks shifts
+                ' A vehicle whose wait alone exceeds the current best's combined score is skipped
+                ' before its travel time is considered.
+                If timeSince <= timeDiff + distDiff Then 'checks time whether system needs to stream line and checks shifts
                     'found available vehicle 
                     'also if day time falls in shift
                     Dim routeTimePosDiffTimeMethod As Double = 0
