@@ -362,7 +362,7 @@ Partial Module modellingCommonCode
                         End If
 
                         exc_WSHs(dayCount - 1, basesCount).Cells(assignmentCounter, 1) = "Hour"
-                        exc_WSHs(dayCount - 1, basesCount).Cells(1, 1).HorizontalAlignment = XlHAlign.xlHAlignRight
+                        exc_WSHs(dayCount - 1, basesCount).Cells(assignmentCounter, 1).HorizontalAlignment = XlHAlign.xlHAlignRight
 
                         ' Column A holds the hour and columns B onward hold one base each, in
                         ' Bases order, followed by Total, Requests, Unresourced and, for
@@ -691,9 +691,9 @@ Partial Module modellingCommonCode
                                             Dim numBasesToRemove As Integer = numCalls - numVehiclesNotInPool
                                             Dim nbr As Integer = 0, snr As Integer = 0
                                             ' snr walks the sorted rows while nbr counts only the
-                                            ' bases BaseCanBeRemoved accepts. sortView needs at
-                                            ' least numBasesToRemove accepted rows.
-                                            While nbr < numBasesToRemove
+                                            ' bases BaseCanBeRemoved accepts. The loop also stops
+                                            ' at the last sorted row.
+                                            While nbr < numBasesToRemove AndAlso snr < sortView.Count
                                                 Dim bid As String = sortView(snr).Row(0), cnt As Integer = sortView(snr).Row(1)
                                                 If BaseCanBeRemoved(bid, CInt(vehicleClassId)) Then
                                                     ' In StationGround mode a base is dropped by editing
@@ -752,9 +752,9 @@ Partial Module modellingCommonCode
                                             Dim nbr As Integer = 0, snr As Integer = 0
                                             ' snr walks the sorted rows while nbr counts only the
                                             ' bases BaseCanBeRemoved accepts, so skipped bases do
-                                            ' not count toward numBasesToRemove. sortView needs at
-                                            ' least numBasesToRemove rows that are accepted.
-                                            While nbr < numBasesToRemove
+                                            ' not count toward numBasesToRemove. The loop also
+                                            ' stops at the last sorted row.
+                                            While nbr < numBasesToRemove AndAlso snr < sortView.Count
                                                 Dim bid As String = sortView(snr).Row(0), cnt As Integer = sortView(snr).Row(1)
                                                 If BaseCanBeRemoved(bid, CInt(vehicleClassId)) Then
                                                     SetBaseCapacity(bid, CInt(vehicleClassId), 0)
@@ -982,7 +982,8 @@ Partial Module modellingCommonCode
 
                                             Case Else
                                                 writeExclamation("Unrecognised travel time option in ModelStationAllocation - " & actualTimeStr, MessageBoxIcon.Stop)
-                                                Exit Sub
+                                                stopAllocation = True
+                                                GoTo ModelCleanUp
                                         End Select
 
                                         ' The duration argument is Released minus InAttendance
@@ -1095,7 +1096,8 @@ Partial Module modellingCommonCode
 
                                 'IF ASS CHANGED, repopulate pool for each test …easier than amending pool after an allocation 
                                 If Not LoadAppliances(RSTableName, Appliances, previousDualStaffingOption, newDualStaffingOption) Then
-                                    Exit Sub
+                                    stopAllocation = True
+                                    GoTo ModelCleanUp
                                 End If
                                 LoadBases(Bases, StTableName)
                                 If incidentLayerNo <> -1 Then sisRemoveOverlay(sis, CShort(incidentLayerNo))
@@ -1177,6 +1179,7 @@ Partial Module modellingCommonCode
             If progressForm.CancelClicked Then Exit For
         Next 'next day
 
+ModelCleanUp:
         'delete temporary table
         sql = "DROP TABLE " & tmpTableName
         ExecuteSql(sql, False, 0)
