@@ -245,7 +245,7 @@ Partial Module modellingCommonCode
                     sb.Append("' ")
                     SearchStarted = True
                 End If
-            Else
+            ElseIf Not incidentTypes.Contains("*") Then
                 sb.Append(" WHERE ")
                 sb.Append(ViewName)
                 sb.Append(".IncidentTypeOriginal IN (")
