@@ -89,6 +89,8 @@ Public Class namedPeriod
                 End While
             End If
         Catch ex As Exception
+            If reader IsNot Nothing Then reader.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
             MsgBox("Error reading tblNamedPeriodElements " & vbNewLine & ex.Message, vbCritical, gvMsgBoxTitle)
             Return False
         End Try
@@ -653,7 +655,7 @@ Public Class namedPeriodElement
 
 
         sbFields.Append("INSERT INTO tblNamedPeriodElements (entPk, StartTime, EndTime")
-        sbValues.Append(String.Format(" VALUES ( {0}, {1}, {2}", entPk, _startTime, _endTime))
+        sbValues.Append(String.Format(System.Globalization.CultureInfo.InvariantCulture, " VALUES ( {0}, {1}, {2}", entPk, _startTime, _endTime))
 
         If Not _days = "" Then
             sbFields.Append(", days")
