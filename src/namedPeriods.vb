@@ -119,9 +119,9 @@ Public Class namedPeriods
             Return True
         End If
         If element.fromDay <> -1 And element.fromMonth <> -1 And element.fromYear <> -1 Then
-            ' if we have a start year, month and day, these define a fixed date, so the incident days must be after this
+            ' if we have a start year, month and day, these define a fixed date, so the incident days must be on or after this
             Dim startDate As New Date(element.fromYear, element.fromMonth, element.fromDay)
-            If (dt.DayOfYear > startDate.DayOfYear And dt.Year >= element.fromYear) Or dt.Year > element.fromYear Then
+            If (dt.DayOfYear >= startDate.DayOfYear And dt.Year >= element.fromYear) Or dt.Year > element.fromYear Then
                 Return True
             Else
                 Return False
