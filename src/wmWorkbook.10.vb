@@ -24,11 +24,11 @@ Partial Public Class wmWorkbook
         If extraApplianceScopeColumn Then
             scenariosSpan += 1
         End If
-        ' These values replace all three, including the extra-column increase above.
+        ' These values adjust all three, keeping the extra-column increase above.
         If coalescedTargets Then
             colNo = 3
-            scenarioTargetsSpan = 3
-            scenariosSpan = 6
+            scenarioTargetsSpan -= 1
+            scenariosSpan -= 1
         End If
 
         'First the basecase/fileName of current workbookobject
@@ -120,8 +120,8 @@ Partial Public Class wmWorkbook
         End If
         If coalescedTargets Then
             colNo = 3
-            scenarioTargetsSpan = 3
-            scenariosSpan = 6
+            scenarioTargetsSpan -= 1
+            scenariosSpan -= 1
         End If
         ' Only the label changes. The columns still follow the same sequence below.
         Dim calloutText As String = "Callouts"
@@ -215,8 +215,8 @@ Partial Public Class wmWorkbook
         End If
         If coalescedTargets Then
             colNo = 3
-            scenarioTargetsSpan = 3
-            scenariosSpan = 6
+            scenarioTargetsSpan -= 1
+            scenariosSpan -= 1
         End If
         'Draw a border around each workbook
         For i As Integer = 0 To numScenarios
@@ -245,10 +245,10 @@ Partial Public Class wmWorkbook
         ' 20.4 does not trigger it.
         If CInt(xlws.Columns(1).columnWidth) > 20 Then
             xlws.Columns(1).columnWidth = 20
-            For i As Integer = 1 To numScenarios
+            For i As Integer = 0 To numScenarios
                 ' Sets columns 8, 8 + span, 8 + 2 * span and so on. For example, two scenarios of
-                ' span 9 give columns 8 and 17.
-                Dim colNo = 8 + ((i - 1) * scenariosSpan)
+                ' span 9 give columns 8, 17 and 26.
+                Dim colNo = 8 + (i * scenariosSpan)
                 xlws.Columns(colNo).columnWidth = 20
             Next
         End If
@@ -363,13 +363,16 @@ Partial Public Class wmWorkbook
         Dim workBookIdParameter As SQLiteParameter = sqlCommand.Parameters.AddWithValue("@workBookId", workBookId)
         Dim retValues As New List(Of String)
         Dim dataReader As SQLiteDataReader = sqlCommand.ExecuteReader()
-        If dataReader.HasRows Then
-            While dataReader.Read()
-                If Not retValues.Contains(dataReader.GetString(0)) Then retValues.Add(dataReader.GetString(0))
-            End While
-        End If
-        dataReader.Close()
-        sqlCommand.Parameters.Remove(workBookIdParameter)
+        Try
+            If dataReader.HasRows Then
+                While dataReader.Read()
+                    If Not retValues.Contains(dataReader.GetString(0)) Then retValues.Add(dataReader.GetString(0))
+                End While
+            End If
+        Finally
+            dataReader.Close()
+            sqlCommand.Parameters.Remove(workBookIdParameter)
+        End Try
         If retValues.Count = 1 AndAlso retValues(0) = "HISTORIC" Then result = 0
         If retValues.Count = 1 AndAlso retValues(0) = "MODEL" Then result = 1
         ' Any two or more distinct values give 2, whatever those values are.
