@@ -147,6 +147,12 @@ Partial Public Class wmWorkbook
 
         Catch ex As Exception
             ' This failure is reported by message box, and _errorMessage is not set.
+            If Not IsNothing(Command) Then Command.Dispose()
+            Connection.Dispose()
+            Try
+                File.Delete(_databaseName)
+            Catch
+            End Try
             topMostMsgBox("SQLite error encountered: " & ex.Message, MessageBoxButtons.OK, MessageBoxIcon.Error, gvMsgBoxTitle)
             Return False
         End Try
@@ -154,6 +160,7 @@ Partial Public Class wmWorkbook
         '
         ' Load base case
         '
+        Try
         Dim scenarioNo As Integer = 0
         ' The base case is always workbook 0, and scenarios are numbered 1..n in list order. The
         ' readers treat Id 0 as the base case.
@@ -199,6 +206,7 @@ Partial Public Class wmWorkbook
         End If
 
         '
+        Finally
         ' Clean up
         '
         _clearDatabaseLists()
@@ -226,6 +234,7 @@ Partial Public Class wmWorkbook
             End If
         Catch ex As Exception
 
+        End Try
         End Try
         '
         ' Update status bar
@@ -260,7 +269,9 @@ Partial Public Class wmWorkbook
         Dim xlApp As New Excel.Application
         ' Opened read-only without updating links, so the source workbook is never changed or
         ' saved.
-        Dim xlWb As Excel.Workbook = xlApp.Workbooks.Open(wb.fileLocation, UpdateLinks:=False, ReadOnly:=True)
+        Dim xlWb As Excel.Workbook = Nothing
+        Try
+        xlWb = xlApp.Workbooks.Open(wb.fileLocation, UpdateLinks:=False, ReadOnly:=True)
         '
         ' Call relevant data import function
         '
@@ -276,9 +287,10 @@ Partial Public Class wmWorkbook
                 res = False
         End Select
         '
+        Finally
         ' Close workbook without trying to save changes
         '
-        xlWb.Close(SaveChanges:=False)
+        If Not IsNothing(xlWb) Then xlWb.Close(SaveChanges:=False)
         '
         ' Quit Excel application
         '
@@ -291,6 +303,7 @@ Partial Public Class wmWorkbook
         GC.Collect()
         GC.WaitForPendingFinalizers()
         GC.Collect()
+        End Try
         '
         '
         '
@@ -355,8 +368,8 @@ Partial Public Class wmWorkbook
             For row As Integer = 2 To myRange.Rows.Count
 
                 ' VB array bounds are inclusive, so this holds Columns.Count + 1 slots; the last
-                ' one is always Nothing. Indexes 2, 3, 4, 5 and 7 below need that many used
-                ' columns or they throw.
+                ' one is always Nothing. Indexes 2, 3, 4 and 5 below, and 7 when stats columns
+                ' are expected, need that many used columns or they throw.
                 Dim rowValue(myRange.Columns.Count) As String
                 For column As Integer = 1 To myRange.Columns.Count
                     rowValue(column - 1) = myws.Cells(row, column).value2
@@ -417,7 +430,7 @@ Partial Public Class wmWorkbook
                         '
                         ' Add column name and value if we are expecting one
                         '
-                        If _hasStatsColumns And Not String.IsNullOrEmpty(rowValue(7)) Then
+                        If _hasStatsColumns AndAlso Not String.IsNullOrEmpty(rowValue(7)) Then
                             sb.Append(", Mean")
                         End If
                         '
@@ -429,7 +442,7 @@ Partial Public Class wmWorkbook
                         ' TargetPosition and column 4 (rowValue(3)) goes to TargetValue.
                         _addSqlParameters(Command, row, workBookId, rowValue(0), scopeType, rowValue(1), rowValue(4), rowValue(5), rowValue(2), rowValue(3), appNo, appStation, appClass, appShift, appHistoric, targetType)
 
-                        If _hasStatsColumns And Not String.IsNullOrEmpty(rowValue(7)) Then
+                        If _hasStatsColumns AndAlso Not String.IsNullOrEmpty(rowValue(7)) Then
                             sb.Append(", @p15")
                             ' @p15 is added after _addSqlParameters, which clears the collection.
                             ' Mean stays NULL when the workbook has no stats columns or the cell
@@ -673,7 +686,7 @@ Partial Public Class wmWorkbook
             Next
         Else
             For Each station As String In otherStations
-                Command.CommandText = "INSERT INTO tblStations (stationName, inBaseCase) VALUES (@p0, 'NO')"
+                Command.CommandText = "INSERT OR IGNORE INTO tblStations (stationName, inBaseCase) VALUES (@p0, 'NO')"
                 _addSqlParameters(Command, station)
                 Command.ExecuteNonQuery()
             Next
