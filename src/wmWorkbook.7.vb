@@ -457,7 +457,7 @@ Partial Public Class wmWorkbook
                         Else
                             If thisMean <> -999 Then
                                 FormatTime(xlws, xlRow, startCol, thisMean)
-                                If IsNothing(baseSLPercent) = False Then
+                                If baseSLPercent <> -999 Then
                                     If baseSLPercent > thisMean Then
                                         'Lower mean between scenarios is better, so colour green
                                         CType(xlws, Excel._Worksheet).Range(ExcelColRef(startCol) & CStr(xlRow)).Font.Color = _
@@ -499,15 +499,16 @@ Partial Public Class wmWorkbook
                             ' the Diff shows the other mean in full. Both missing leaves the
                             ' cell blank.
                             If (baseSLPercent <> -999) Or (thisMean <> -999) Then
-                                If baseSLPercent = -999 Then baseSLPercent = 0
+                                Dim diffBase As Double = baseSLPercent
+                                If diffBase = -999 Then diffBase = 0
                                 If thisMean = -999 Then thisMean = 0
-                                FormatTime(xlws, xlRow, startCol, Math.Abs(thisMean - baseSLPercent))
-                                If baseSLPercent > thisMean Then
+                                FormatTime(xlws, xlRow, startCol, Math.Abs(thisMean - diffBase))
+                                If diffBase > thisMean Then
                                     'Lower mean between scenarios is better, so colour green
                                     CType(xlws, Excel._Worksheet).Range(ExcelColRef(startCol) & CStr(xlRow)).Font.Color = _
                                         System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Green)
                                 End If
-                                If baseSLPercent < thisMean Then
+                                If diffBase < thisMean Then
                                     CType(xlws, Excel._Worksheet).Range(ExcelColRef(startCol) & CStr(xlRow)).Font.Color = _
                                         System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                                 End If
