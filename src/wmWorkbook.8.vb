@@ -25,15 +25,20 @@ Partial Public Class wmWorkbook
         uniqueTargets.AddRange(baseTargets)
 
         If otherTargets.Count > 0 Then
-            uniqueTargets.AddRange(otherTargets)
+            For Each otherTarget As attendanceTarget In otherTargets
+                Dim otherName As String = otherTarget.Name
+                If Not uniqueTargets.Exists(Function(u) u.Name = otherName) Then
+                    uniqueTargets.Add(otherTarget)
+                End If
+            Next
         End If
 
         '//Remove "total" and "no target" rows as these will also break the code below
         For i As Integer = uniqueTargets.Count - 1 To 0 Step -1
             ' Matching is case-insensitive. Existing "Total" and "No target" entries are dropped
             ' so they are added back once, below, in a fixed order. Walking backwards keeps the
-            ' remaining indices valid during removal. A target present in both lists is not merged
-            ' and gives one row for each occurrence.
+            ' remaining indices valid during removal. A target present in both lists is added
+            ' once, from the baseline list, and gives a single row.
             If (uniqueTargets(i).Name.ToUpper = "TOTAL" Or uniqueTargets(i).Name.ToUpper = "NO TARGET") Then
                 uniqueTargets.Remove(uniqueTargets(i))
             End If
