@@ -459,11 +459,11 @@ Partial Public Class wmWorkbook
                                 ' When only one side has a time, the missing side counts as zero.
                                 ' A row with neither time is left blank.
                                 If oddHold <> -999 Or calcHold <> -999 Then
-                                    If oddHold = -999 Then oddHold = 0
+                                    Dim oddCmp As Double = If(oddHold = -999, 0, oddHold)
                                     If calcHold = -999 Then calcHold = 0
-                                    FormatTime(xlws, xlRow, colCount, Math.Abs(calcHold - oddHold))
-                                    If oddHold > calcHold Then xlws.Range(xlws.Cells(xlRow, colCount), xlws.Cells(xlRow, colCount)).Font.Color = ColorTranslator.ToOle(Color.Green)
-                                    If oddHold < calcHold Then xlws.Range(xlws.Cells(xlRow, colCount), xlws.Cells(xlRow, colCount)).Font.Color = ColorTranslator.ToOle(Color.Red)
+                                    FormatTime(xlws, xlRow, colCount, Math.Abs(calcHold - oddCmp))
+                                    If oddCmp > calcHold Then xlws.Range(xlws.Cells(xlRow, colCount), xlws.Cells(xlRow, colCount)).Font.Color = ColorTranslator.ToOle(Color.Green)
+                                    If oddCmp < calcHold Then xlws.Range(xlws.Cells(xlRow, colCount), xlws.Cells(xlRow, colCount)).Font.Color = ColorTranslator.ToOle(Color.Red)
 
                                 End If
                             End If
@@ -494,7 +494,7 @@ Partial Public Class wmWorkbook
                 sqlCommand.ExecuteNonQuery()
                 sqlCommand.Parameters.Clear()
             Catch ex As Exception
-
+                topMostMsgBox("SQLite error encountered: " & ex.Message, MessageBoxButtons.OK, MessageBoxIcon.Error, gvMsgBoxTitle)
             End Try
         Next
     End Sub
