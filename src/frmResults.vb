@@ -738,7 +738,8 @@ Public Class frmResults
         Cursor.Current = Cursors.WaitCursor
 
         ' Get an Excel object
-        exwb = CType(CreateObject("Excel.Application"), Excel.Application).Workbooks.Add
+        Dim excelApp As Excel.Application = CType(CreateObject("Excel.Application"), Excel.Application)
+        exwb = excelApp.Workbooks.Add
 
         ' Add worksheets
         ' Title pages
@@ -866,6 +867,8 @@ Public Class frmResults
 
         exwb.Close()
         exwb = Nothing
+        excelApp.Quit()
+        If System.Runtime.InteropServices.Marshal.IsComObject(excelApp) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelApp)
 
 
         Return msg

@@ -214,8 +214,9 @@ Partial Module modellingCommonCode
                 Exit Sub
             End Try
         End If
-        ' CreateObject starts a new Excel instance. Only the workbook reference is kept.
-        exc_WBK = CType(CreateObject("Excel.Application"), Microsoft.Office.Interop.Excel.Application).Workbooks.Add
+        ' CreateObject starts a new Excel instance, which is quit once the workbook is written.
+        Dim exc_App As Microsoft.Office.Interop.Excel.Application = CType(CreateObject("Excel.Application"), Microsoft.Office.Interop.Excel.Application)
+        exc_WBK = exc_App.Workbooks.Add
 
         Dim assignmentNum As Long = 0
         Dim resultSet As DataSet
@@ -1224,6 +1225,8 @@ ModelCleanUp:
             End If
             exc_WBK.Close()
         End If
+        exc_App.Quit()
+        If System.Runtime.InteropServices.Marshal.IsComObject(exc_App) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(exc_App)
 
         'Get and display elapsed time
         Dim elapsedTime As Double
