@@ -195,7 +195,7 @@ Partial Module modellingCommonCode
                 CheckVehiclePoolForVehicleAvailable = True
             End If
         Else
-            '#1729 New Shift system  
+            'New Shift system  
             'stuff that timeInShift needs
             Dim availabilityChance As Integer = 100
             Dim bookedUntil As Double = -1.0
@@ -801,7 +801,7 @@ Partial Module modellingCommonCode
         ' Gets the nearest station on route cost from a list of candidate stations
         Dim bOK As Boolean = False
         ' This is a sentinel. A candidate whose cost is 1,000,000 or more is never picked.
-        Dim dRouteCost As Double = 1000000 ' #1306           ' should really be VALUE_INFINITY
+        Dim dRouteCost As Double = 1000000 ' should really be VALUE_INFINITY
         Dim bFoundit As Boolean = False
         Dim sBaseId As String = ""
         Dim dBestRouteCost As Double = 0
