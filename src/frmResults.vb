@@ -2905,19 +2905,16 @@ Public Class frmResults
 
                         If incidentTargetNotNone = True Then
 
+                            ' Get the response time for THIS unit. For example, chooseAs 0.5000 and
+                            ' arrival 0.5050 give 0.005 days * 1440 = 7.2 minutes. The test below
+                            ' uses <=, so a unit exactly on its target passes. A relative target
+                            ' whose preceding arrival can't be found keeps this time.
                             Dim responseTime As Double = (endDateTimeMilSepNoIncVeh - chooseAs) * 24 * 60
-
-                            ' Get the response time for THIS unit
                             If responseTargetForThisIncidentAndCurrentUnit.IsRelative Then
                                 Dim dtPreviousAbsTime As DateTime = Nothing
                                 If Globals.GetInAttendanceDateTime(ViewToUse, incNo, responseTargetForThisIncidentAndCurrentUnit.PrecedingAbsolutePosition, dtPreviousAbsTime) Then
                                     responseTime = CDbl((dr.Item("InAttendance").tooadate - dtPreviousAbsTime.ToOADate()) * 24 * 60)
                                 End If
-                            Else
-                                ' For example, chooseAs 0.5000 and arrival 0.5050 give 0.005 days
-                                ' * 1440 = 7.2 minutes. The test below uses <=, so a unit exactly
-                                ' on its target passes.
-                                responseTime = (endDateTimeMilSepNoIncVeh - chooseAs) * 24 * 60
                             End If
 
                             'NB this is where the benchmarks are assessed. 
