@@ -348,11 +348,15 @@ Public Class FormExport
                 'get information about incident class mapped to callout class via base log type
                 If byIncCategory Then
                     If Not LoadResponseTimes(responseTargets, "INCIDENT") Then
+                        filters.SetFilters()
+                        Cursor.Current = Cursors.Default
                         Exit Sub
                     End If
                     LoadIncidentClassMapping(incClassMap)
                 Else
                     If Not LoadResponseTimes(responseTargets, "LIFE") Then
+                        filters.SetFilters()
+                        Cursor.Current = Cursors.Default
                         Exit Sub
                     End If
                 End If
@@ -380,6 +384,10 @@ Public Class FormExport
                         calcRdr = calcCmd.ExecuteReader()
                     Catch ex As Exception
                         MsgBox("Error executing SQL: " & calcSql & vbCrLf & ex.Message, MsgBoxStyle.Critical, gvMsgBoxTitle)
+                        ExecuteSql("DROP TABLE " & resTable, True)
+                        ExecuteSql("DROP VIEW " & viewName, True)
+                        filters.SetFilters()
+                        Cursor.Current = Cursors.Default
                         Exit Sub
                     End Try
                     Dim prgfrm As New frmProcessing

@@ -151,7 +151,7 @@ Partial Module Globals
                         If res(i) <> "NULL" Then
                             If used(i) Then
                                 'Add speech marks
-                                sbValues.AppendFormat("""{0}""", res(i))
+                                sbValues.AppendFormat("""{0}""", res(i).Replace("""", """"""))
                             Else
                                 sbValues.Append(res(i))
                             End If
@@ -187,6 +187,7 @@ Partial Module Globals
                 'close file
                 swExcelSheet.Close()
                 swExcelSheet.Dispose()
+                ok = True
 
             Else
 

@@ -137,7 +137,7 @@ Partial Public Class wmWorkbook
         Dim bApplianceScope = (0 < CountRecordsInSqlite(sqlCommand, String.Format("tblCompatt WHERE workbookId=0 AND ScopeType='{0}'", "APPLIANCE")))
 
         'Create excel app and workBook, add "Title Page" worksheet: shows selected scenarios
-        Dim excelApp As Excel.Application = New Excel.Application
+        Dim excelApp As Excel.Application
         excelApp = CreateObject("Excel.Application")
         Dim wb As Excel.Workbook = excelApp.Workbooks.Add
         Dim ws As Excel.Worksheet = wb.Worksheets.Add
@@ -301,7 +301,7 @@ Partial Public Class wmWorkbook
         Dim nonBaseCaseStations = PopulateListFromSqliteColumn(sqlCommand, "SELECT stationName FROM tblStations WHERE inBaseCase='NO' ORDER BY Id")
 
         'Create excel app and workBook, add "Title Page" worksheet
-        Dim excelApp As Excel.Application = New Excel.Application
+        Dim excelApp As Excel.Application
         excelApp = CreateObject("Excel.Application")
         Dim wb As Excel.Workbook = excelApp.Workbooks.Add()
         Dim ws As Excel.Worksheet = wb.Worksheets.Add

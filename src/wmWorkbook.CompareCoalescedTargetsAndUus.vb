@@ -24,7 +24,7 @@ Partial Public Class wmWorkbook
                                        coalescedScenarioAttTargets, _baseCaseAttendanceTargets)
         Next
 
-        Dim myAppDefinition = New Excel.Application
+        Dim myAppDefinition As Excel.Application
         Dim oXL As Excel.Application = CreateObject("Excel.Application")
         Dim oWb As Excel.Workbook = oXL.Workbooks.Add
         Dim ownersWs, scenarioWs As Excel.Worksheet

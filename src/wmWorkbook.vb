@@ -310,13 +310,13 @@ Partial Public Class wmWorkbook
             If File.Exists(Me._fileLocation) = True Then
 
                 Dim xlApp As New Application             ' Excel
-                Dim xlWorkBook As Workbook               ' Excel's workbook
-
-                ' The workbook is opened with UpdateLinks False and ReadOnly True, so no link
-                ' prompt appears and the file cannot be changed.
-                xlWorkBook = xlApp.Workbooks.Open(fileLocation, False, True)
+                Dim xlWorkBook As Workbook = Nothing     ' Excel's workbook
 
                 Try
+
+                    ' The workbook is opened with UpdateLinks False and ReadOnly True, so no link
+                    ' prompt appears and the file cannot be changed.
+                    xlWorkBook = xlApp.Workbooks.Open(fileLocation, False, True)
 
                     ' If we get two or more sheets  ...
                     If xlWorkBook.Worksheets.Count >= 2 Then
@@ -437,10 +437,10 @@ Partial Public Class wmWorkbook
 
                 Finally
 
-                    ' The finally block always closes the workbook without saving and quits Excel.
-                    ' It also releases the COM reference and forces collection so that the Excel
-                    ' process does not stay running after the read.
-                    xlWorkBook.Close(SaveChanges:=False)
+                    ' The finally block closes the workbook, if it opened, without saving and always
+                    ' quits Excel. It also releases the COM reference and forces collection so that
+                    ' the Excel process does not stay running after the read.
+                    If xlWorkBook IsNot Nothing Then xlWorkBook.Close(SaveChanges:=False)
 
                     xlApp.Quit()
                     System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp)
@@ -464,6 +464,8 @@ Partial Public Class wmWorkbook
         Catch ex As Exception
 
         End Try
+
+        openWorkbook = Me._workbookType
 
     End Function
 

@@ -3,13 +3,14 @@ Imports Talbenor.WorkloadModeller
 
 Public Class ExportTests
     Private Shared Function Export(mm As Talbenor.SIS.GisLink.Library.MapModeller, extension As String,
-                                   Optional attendance As Boolean = False) As String
+                                   Optional attendance As Boolean = False, Optional allCallouts As Boolean = False) As String
         Dim output = TestHost.NewFile(extension)
         Dim form As New FormExport(mm)
         TestHost.ShowAndDrive(form, Sub()
                                         form.RadioButtonExportCallouts.Checked = Not attendance
                                         form.RadioButtonExportAttendanceAnalysis.Checked = attendance
                                         form.RadioButtonIncidentCategories.Checked = True
+                                        If allCallouts Then form.RadioButtonAllCallouts.Checked = True
                                         form.cbTable.SelectedItem = "Historic Data"
                                         form.ButtonExport.PerformClick()
                                     End Sub, TestHost.FileDialogAnswer(output))
@@ -30,6 +31,21 @@ Public Class ExportTests
         Assert.Equal(6, sheet.RangeUsed().RowCount())
         Assert.Equal("S1P1", sheet.Cell(2, 2).GetString())
         Assert.Equal("Export complete", TestHost.Messages.Last())
+        ' A double quote in a value is doubled, so the columns stay in line.
+        Globals.ExecuteSql("UPDATE tblVehicleClasses SET VehicleClass = 'Rescue ""R""' WHERE VehicleClass = 'Rescue'")
+        Assert.EndsWith(",""Rescue """"R"""""",""S2"",5000,5000", File.ReadAllLines(Export(mm, ".csv")).Single(Function(l) l.Contains("S2R1")))
+    End Sub
+
+    <Fact>
+    Public Sub AnAllCalloutExportStoppedByItsTargetsPutsTheFiltersBack()
+        Dim mm = TestHost.Start()
+        ImportTests.ImportTestData(mm)
+        AttendanceTests.SetTargets()
+        Globals.ExecuteSql("UPDATE tblIncidentResponseTimes SET TargetType = 'Relative' WHERE IncidentCategoryPk = 1 AND VehicleArrivalPosition = 1")
+        TestHost.Document.SetProfile("WorkloadModeller::Filters::ApplyFilterVehicle$", "Yes")
+        Export(mm, ".csv", True, True)
+        Assert.Equal("Target for vehicle 1 in Fire cannot be Relative", TestHost.Messages.Last())
+        Assert.Equal("Yes", TestHost.Document.GetProfile("WorkloadModeller::Filters::ApplyFilterVehicle$", ""))
     End Sub
 
     <Fact>

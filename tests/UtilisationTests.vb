@@ -44,7 +44,7 @@ Public Class UtilisationTests
         Assert.Equal(1.0, tuesday.Cell(10, 3).GetDouble())
         Assert.Equal(2.0, tuesday.Cell(16, 3).GetDouble())
         Dim workbook As New wmWorkbook
-        workbook.openWorkbook(output)
+        Assert.Equal(wmWorkbookType.UtilisationByStation, workbook.openWorkbook(output))
         Assert.Equal(wmWorkbookType.UtilisationByStation, workbook.workbookType)
     End Sub
 
